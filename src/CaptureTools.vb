@@ -212,7 +212,9 @@ Module CaptureTools
         Dim filePath As String = baseDir & "snapshots\" & uploadFileName
         ' The JPEG is saved locally first, because the upload sends this file and the announcement
         ' reports its length on disk.
-        bmp.Save(filePath, ImageFormat.Jpeg)
+        Using file As New FileStream(filePath, FileMode.Create)
+            bmp.Save(file, ImageFormat.Jpeg)
+        End Using
         Dim fileLength As Integer = FileLen(filePath)
         'we can upload, we can upload!!!1111
         Dim MyWebClient As New WebClient

@@ -201,7 +201,7 @@ Partial Public Class MainForm
             Tools.frmRegion = New RegionForm
         End If
 
-        Dim loc As New Point(Preferences.RegionX, Preferences.RegionY)
+        Dim loc As New Drawing.Point(Preferences.RegionX, Preferences.RegionY)
         Tools.frmRegion.Location = loc
         Dim size As New Size(Preferences.RegionWidth, Preferences.RegionHeight)
         Tools.frmRegion.Size = size
@@ -211,6 +211,16 @@ Partial Public Class MainForm
     ' ATTENDEE (SNAPSHOT) BUTTONS
 #Region "ATTENDEE (SNAPSHOT) BUTTONS"
     'for screenshot
+    Private Sub captureRegionButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        ' The capture is shown for a drag selection, and the selected rectangle is then cropped.
+        Me.Hide()
+        PrEvents.designCaptureScreenReadyHandler(New PrEvents.CaptureScreenReadyEventHandler(AddressOf Tools.myRegionSelector.startSelection))
+        PrEvents.designCaptureRegionReadyHandler(New PrEvents.CaptureRegionReadyEventHandler(AddressOf CaptureTools.doCrop))
+        If Not CaptureTools.beginCaptureScreen() Then
+            Me.Show()
+            Tools.displayError("snapshot_error", "UNKNOWN")
+        End If
+    End Sub
     Private Sub captureFullScreen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles captureFullScreen.Click
         ' The form is hidden before the capture starts. If the capture cannot start, it is shown
         ' again and an error is displayed.
@@ -283,7 +293,7 @@ Partial Public Class MainForm
         If ProjectionTools.monitors.Length > 1 Then
 
             addMonitors(ProjectionTools.monitors)
-            MonitorMenu.Show(Me.projectFullScreenButton, New Point(0, Me.projectFullScreenButton.Height))
+            MonitorMenu.Show(Me.projectFullScreenButton, New Drawing.Point(0, Me.projectFullScreenButton.Height))
 
         Else
             ProjectionTools.projectMonitor(Nothing)
@@ -477,7 +487,7 @@ Partial Public Class MainForm
         ' window that passed the filter.
         Tools.EnumDesktopWindows(IntPtr.Zero, f, Nothing)
 
-        ApplicationMenu.Show(Me.projectFromListButton, New Point(0, Me.projectFromListButton.Height))
+        ApplicationMenu.Show(Me.projectFromListButton, New Drawing.Point(0, Me.projectFromListButton.Height))
     End Sub
 
     ''' <summary>

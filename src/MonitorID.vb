@@ -18,7 +18,7 @@ Public Class MonitorID
         Dim style As Integer = CInt(FontStyle.Bold)
         ' A 200-unit em size and a 10,10 origin keep the digit clear of the form's edge.
         Dim size As Integer = 200
-        Dim origin As Point = New Point(10, 10)
+        Dim origin As Drawing.Point = New Drawing.Point(10, 10)
         Dim format As StringFormat = StringFormat.GenericDefault
         path.AddString(CStr(id), family, style, size, origin, format)
         ' Limiting the region to the digit outlines leaves only the number visible on the

@@ -38,6 +38,13 @@ Partial Public Class PrEvents
         AddHandler PrEvents.SelectedWindowReady, d
     End Sub
 
+    Public Shared Sub removeAllCaptureScreenReadyHandlers()
+        ' Same rule: only the preview, the crop and the region selection are detached.
+        RemoveHandler PrEvents.CaptureScreenReady, AddressOf CaptureTools.imagePreviewShow
+        RemoveHandler PrEvents.CaptureScreenReady, AddressOf CaptureTools.doCrop
+        RemoveHandler PrEvents.CaptureScreenReady, AddressOf Tools.myRegionSelector.startSelection
+    End Sub
+
     Public Shared Sub removeAllCaptureRegionReadyHandlers()
         ' Only these named methods are removed; other delegates stay attached. RemoveHandler does
         ' nothing for a handler that is not attached.

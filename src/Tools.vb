@@ -76,19 +76,19 @@ End Class
     Public Const CONTOUR_SELECTING As Integer = 0
     Public Const CONTOUR_PROJECTING As Integer = 1
     ''' <summary>
-    ''' Images load when the module is first used. Image.FromFile throws if a file cannot be read,
-    ''' and in a module initializer that failure surfaces on the first access to any Tools member.
+    ''' Images load when the module is first used. loadImage throws if a file cannot be read, and
+    ''' in a module initializer that failure surfaces on the first access to any Tools member.
     ''' </summary>
-    Public region2Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\selection2.ico")
-    Public region1Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\selection1.ico")
-    Public fullscreen2Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\fullscreen2.ico")
-    Public fullscreen1Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\fullscreen1.ico")
-    Public list2Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\list2.ico")
-    Public list1Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\list1.ico")
-    Public penPic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\pen.ico")
-    Public noPenPic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\penoff.ico")
-    Public wand2Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\mWand2.ico")
-    Public wand1Pic As System.Drawing.Image = System.Drawing.Image.FromFile(baseDir + "graphics\mWand.ico")
+    Public region2Pic As System.Drawing.Image = loadImage(baseDir + "graphics\selection2.ico")
+    Public region1Pic As System.Drawing.Image = loadImage(baseDir + "graphics\selection1.ico")
+    Public fullscreen2Pic As System.Drawing.Image = loadImage(baseDir + "graphics\fullscreen2.ico")
+    Public fullscreen1Pic As System.Drawing.Image = loadImage(baseDir + "graphics\fullscreen1.ico")
+    Public list2Pic As System.Drawing.Image = loadImage(baseDir + "graphics\list2.ico")
+    Public list1Pic As System.Drawing.Image = loadImage(baseDir + "graphics\list1.ico")
+    Public penPic As System.Drawing.Image = loadImage(baseDir + "graphics\pen.ico")
+    Public noPenPic As System.Drawing.Image = loadImage(baseDir + "graphics\penoff.ico")
+    Public wand2Pic As System.Drawing.Image = loadImage(baseDir + "graphics\mWand2.ico")
+    Public wand1Pic As System.Drawing.Image = loadImage(baseDir + "graphics\mWand.ico")
     Private settings As Collection = New Collection
     Private settingsLoaded As Boolean = False
     Public form1 As MainForm
@@ -111,7 +111,8 @@ End Class
     Public Declare Function SetWindowLong Lib "user32" Alias "SetWindowLongA" (ByVal hwnd As Long, ByVal nIndex As Long, ByVal dwNewLong As Long) As Long
     Public Declare Function CallWindowProc Lib "user32" Alias "CallWindowProcA" (ByVal lpPrevWndFunc As Long, ByVal hwnd As Long, ByVal msg As Long, ByVal wParam As Long, ByVal lParam As Long) As Long
     Public Declare Function SetCursor Lib "user32" (ByVal hCursor As IntPtr) As Long
-    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (ByVal lpClassName As String, ByVal lpWindowName As String) As IntPtr
+    ' Both names may be Nothing, which Mono's in-out VB string marshalling can't take: they go as plain C strings.
+    Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
     Public Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Long, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Long
     Public Declare Function SetCapture Lib "user32" (ByVal hwnd As IntPtr) As IntPtr
     Public Declare Function ReleaseCapture Lib "user32" () As Long
@@ -312,6 +313,24 @@ End Class
         ' it off never has it switched on. fuWinIni 0 changes the live setting without writing it
         ' to the user profile.
         If originalScreenSaverState = 1 Then SystemParametersInfo(SPI_SETSCREENSAVEACTIVE, IIf(Active, 1, 0), 0, 0)
+    End Sub
+
+    ''' <summary>
+    ''' Image.FromFile hands libgdiplus the literal path, while a FileStream maps it as the other
+    ''' file calls do. The stream stays open for the image's lifetime.
+    ''' </summary>
+    Private Function loadImage(ByVal path As String) As System.Drawing.Image
+        Return System.Drawing.Image.FromStream(New FileStream(path, FileMode.Open, FileAccess.Read))
+    End Function
+
+    ''' <summary>
+    ''' endIt lets projectorClosing go on while projecting. The close is posted, so it also works
+    ''' from inside projectorClosing.
+    ''' </summary>
+    Public Sub prepareToEnd()
+        ProjectionTools.endIt = True
+        ProjectionTools.stopProjection()
+        form1.BeginInvoke(New MethodInvoker(AddressOf form1.closeAll))
     End Sub
 
     Public Sub createVersionText()
