@@ -596,11 +596,11 @@ End Class
     End Sub
 
     ''' <summary>
-    ''' The "Showing: " prefix is added only for type 1. The stop button appears only for types 0
+    ''' The "Showing: " prefix is added only for NT_SHOWING. The stop button appears only for types 0
     ''' and 2, and only when the internal projector is not used.
     ''' </summary>
     Public Sub setNotification(ByVal showIt As Boolean, Optional ByVal text As String = "", Optional ByVal type As Integer = NT_NOTIFYING)
-        form1.notificationLabel.Text = IIf(type = 1, "Showing: ", "") & text
+        form1.notificationLabel.Text = IIf(type = NT_SHOWING, "Showing: ", "") & text
         form1.notificationLabel.Visible = showIt
         form1.stopProjectionButton.Visible = Not Preferences.useInternalProjector And (type = 0 Or type = 2)
     End Sub

@@ -1,0 +1,150 @@
+Imports System.IO
+Imports System.Threading
+
+''' <summary>
+''' The room around the Projector under test. The Projector runs in this process from its own Main
+''' on a UI thread, as the room starts it. The room plays its calls from a movie file that this side
+''' appends to, and reads the Projector's calls to the room from standard output.
+''' </summary>
+Public Module Room
+    Public Const MOVIE As String = "/tmp/projector-tests.swf"
+    Public Const ROOM_NAME As String = "Room42"
+    Public Const UPLOAD_PORT As Integer = 8089
+    Private ui As Thread
+    Private calls As New CallLog
+    ''' <summary>
+    ''' The movie and FlashVars that the Projector loaded at start.
+    ''' </summary>
+    Public loadedMovie, loadedFlashVars As String
+
+    ''' <summary>
+    ''' Starts the Projector unless it runs, and gives it the room settings of an operator.
+    ''' After a close, a new start begins as a new process would, with the room not yet told.
+    ''' </summary>
+    Public Sub start()
+        If ui IsNot Nothing AndAlso ui.IsAlive Then Return
+        Console.SetOut(calls)
+        File.WriteAllText(MOVIE, "")
+        Tools.form1 = Nothing
+        Tools.frmRegion = Nothing
+        Tools.mySettingsCapt = Nothing
+        FlashModule.alreadyNotified = False
+        ui = New Thread(AddressOf MainForm.Main)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        waitFor(Function() Tools.form1 IsNot Nothing AndAlso Tools.form1.projectorCommunicator.Movie IsNot Nothing, False)
+        onUi(Sub()
+                 loadedMovie = Tools.form1.projectorCommunicator.Movie
+                 loadedFlashVars = Tools.form1.projectorCommunicator.FlashVars
+                 Tools.form1.projectorCommunicator.Movie = MOVIE
+             End Sub)
+        sendRoomSettings(True)
+    End Sub
+
+    Public Sub sendRoomSettings(ByVal isOperator As Boolean, Optional ByVal autoName As String = "shot", Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False)
+        Dim uploadServer As String = "127.0.0.1:" & UPLOAD_PORT
+        send("sendRoomSettings", "7", ROOM_NAME, "42", "127.0.0.1", uploadServer, isOperator, "100", "100", "800", "600", "80", False, False,
+             "5", "1000", "5900", "5901", autoName, "1", False, doAutoName, uploadImmediately)
+        waitFor(Function() Preferences.roomID = 42 And Preferences.isOperator = isOperator And Preferences.doAutoName = doAutoName)
+    End Sub
+
+    ''' <summary>
+    ''' Appends one room call to the movie; booleans go as &lt;true/&gt; and &lt;false/&gt;.
+    ''' </summary>
+    Public Sub send(ByVal name As String, ByVal ParamArray args() As Object)
+        Dim line As String = "<invoke name=""" & name & """ returntype=""xml""><arguments>"
+        For Each a As Object In args
+            line &= If(TypeOf a Is Boolean, If(a, "<true/>", "<false/>"), "<string>" & Security.SecurityElement.Escape(a) & "</string>")
+        Next
+        File.AppendAllText(MOVIE, line & "</arguments></invoke>" & vbLf)
+    End Sub
+
+    Public Sub onUi(ByVal action As Action)
+        Tools.form1.Invoke(action)
+    End Sub
+
+    Public Function onUi(Of T)(ByVal f As Func(Of T)) As T
+        Return Tools.form1.Invoke(f)
+    End Function
+
+    ''' <summary>
+    ''' Waits up to the timeout for the condition, read on the UI thread unless onUiThread is False.
+    ''' </summary>
+    Public Sub waitFor(ByVal condition As Func(Of Boolean), Optional ByVal onUiThread As Boolean = True, Optional ByVal timeoutMs As Integer = 10000)
+        Dim until As Date = Date.Now.AddMilliseconds(timeoutMs)
+        While Not If(onUiThread, onUi(condition), condition())
+            If Date.Now > until Then Throw New TimeoutException("The Projector did not get there in time.")
+            Thread.Sleep(50)
+        End While
+    End Sub
+
+    ''' <summary>
+    ''' How many calls the room has had so far, to wait for the ones after it.
+    ''' </summary>
+    Public Function mark() As Integer
+        Return calls.count()
+    End Function
+
+    ''' <summary>
+    ''' The first call to the room with this name after the mark.
+    ''' </summary>
+    Public Function waitForCall(ByVal name As String, ByVal since As Integer, Optional ByVal timeoutMs As Integer = 10000) As String
+        Dim found As String = Nothing
+        waitFor(Function()
+                    found = calls.find("<invoke name=""" & name & """", since)
+                    Return found IsNot Nothing
+                End Function, False, timeoutMs)
+        Return found
+    End Function
+
+    Public Function callsSince(ByVal name As String, ByVal since As Integer) As Integer
+        Return calls.countOf("<invoke name=""" & name & """", since)
+    End Function
+
+    ''' <summary>
+    ''' Standard output, kept line by line and passed on.
+    ''' </summary>
+    Private Class CallLog
+        Inherits TextWriter
+        Private ReadOnly original As TextWriter = Console.Out
+        Private ReadOnly lines As New List(Of String)
+        Private current As New Text.StringBuilder
+
+        Public Overrides ReadOnly Property Encoding As Text.Encoding
+            Get
+                Return original.Encoding
+            End Get
+        End Property
+
+        Public Overrides Sub Write(ByVal value As Char)
+            original.Write(value)
+            SyncLock lines
+                If value = ControlChars.Lf Then
+                    lines.Add(current.ToString())
+                    current.Clear()
+                Else
+                    current.Append(value)
+                End If
+            End SyncLock
+        End Sub
+
+        Public Function count() As Integer
+            SyncLock lines
+                Return lines.Count
+            End SyncLock
+        End Function
+
+        Public Function find(ByVal start As String, ByVal since As Integer) As String
+            SyncLock lines
+                Return lines.Skip(since).FirstOrDefault(Function(l) l.StartsWith(start))
+            End SyncLock
+        End Function
+
+        Public Function countOf(ByVal start As String, ByVal since As Integer) As Integer
+            SyncLock lines
+                Return lines.Skip(since).Count(Function(l) l.StartsWith(start))
+            End SyncLock
+        End Function
+    End Class
+End Module

@@ -1,0 +1,58 @@
+''' <summary>
+''' The snapshot settings dialog, opened from the capture tab's settings button.
+''' </summary>
+Public Class SnapshotSettingsTests
+    Public Sub New()
+        Room.start()
+    End Sub
+
+    Private Function openDialog() As SettingsCapt
+        Room.onUi(Sub()
+                      Tools.form1.TabControl1.SelectedIndex = 1
+                      Tools.form1.settingsCaptButton.PerformClick()
+                  End Sub)
+        Room.waitFor(Function() Tools.mySettingsCapt IsNot Nothing AndAlso Tools.mySettingsCapt.Visible)
+        Return Room.onUi(Function() Tools.mySettingsCapt)
+    End Function
+
+    <Fact>
+    Public Sub OkWithAnAutoNameSavesAndTellsTheRoom()
+        Dim dialog As SettingsCapt = openDialog()
+        Dim mark As Integer = Room.mark()
+        Room.onUi(Sub()
+                      dialog.doAutoName.Checked = True
+                      dialog.autoName.Text = "slide"
+                      dialog.uploadImmediately.Checked = True
+                      dialog.okButton.PerformClick()
+                  End Sub)
+        Dim sent As String = Room.waitForCall("setCaptureSettings", mark)
+        Assert.Contains("<string>slide</string><number>" & Preferences.autoNameCounter & "</number><false/><true/><true/>", sent)
+        Assert.True(Preferences.doAutoName And Preferences.uploadImmediately)
+        Assert.Equal("slide", Preferences.autoName)
+        Assert.False(Room.onUi(Function() dialog.Visible))
+        Room.onUi(Sub()
+                      dialog.doAutoName.Checked = False
+                      dialog.okButton.PerformClick()
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OkWithAnEmptyAutoNameIsRefused()
+        Room.send("sendRoomSettings", "7", Room.ROOM_NAME, "42", "127.0.0.1", "127.0.0.1", True, "100", "100", "800", "600", "80", False, True,
+                  "5", "1000", "5900", "5901", "kept", "1", False, False, False)
+        Room.waitFor(Function() Preferences.useInternalProjector)
+        Dim dialog As SettingsCapt = openDialog()
+        Dim mark As Integer = Room.mark()
+        Room.onUi(Sub()
+                      dialog.doAutoName.Checked = True
+                      dialog.autoName.Text = ""
+                      dialog.okButton.PerformClick()
+                  End Sub)
+        Assert.Contains("<string>snapshot_error</string><string>AUTONAME_EMPTY</string>", Room.waitForCall("sendError", mark))
+        Assert.Equal("kept", Preferences.autoName)
+        Assert.False(Preferences.doAutoName)
+        Assert.True(Room.onUi(Function() dialog.Visible))
+        Room.onUi(Sub() dialog.Button1.PerformClick())
+        Room.sendRoomSettings(True)
+    End Sub
+End Class
