@@ -8,7 +8,7 @@ export MONO_IOMAP = all
 
 build:
 	dotnet build stubs/op4/op4.vbproj
-	-dotnet build stubs/upload/upload.vbproj
+	dotnet build stubs/upload/upload.vbproj
 	dotnet build tests/Projector.Tests.vbproj
 
 install: build

@@ -42,11 +42,78 @@ Public Module Room
         sendRoomSettings(True)
     End Sub
 
-    Public Sub sendRoomSettings(ByVal isOperator As Boolean, Optional ByVal autoName As String = "shot", Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False)
+    Public Sub sendRoomSettings(ByVal isOperator As Boolean, Optional ByVal internalProjector As Boolean = False, Optional ByVal autoName As String = "shot",
+                                Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False)
         Dim uploadServer As String = "127.0.0.1:" & UPLOAD_PORT
-        send("sendRoomSettings", "7", ROOM_NAME, "42", "127.0.0.1", uploadServer, isOperator, "100", "100", "800", "600", "80", False, False,
+        send("sendRoomSettings", "7", ROOM_NAME, "42", "127.0.0.1", uploadServer, isOperator, "100", "100", "800", "600", "80", False, internalProjector,
              "5", "1000", "5900", "5901", autoName, "1", False, doAutoName, uploadImmediately)
-        waitFor(Function() Preferences.roomID = 42 And Preferences.isOperator = isOperator And Preferences.doAutoName = doAutoName)
+        waitFor(Function() Preferences.roomID = 42 And Preferences.isOperator = isOperator And Preferences.useInternalProjector = internalProjector And
+                    Preferences.doAutoName = doAutoName And Preferences.autoName = autoName)
+    End Sub
+
+    ''' <summary>
+    ''' The Projector started, with no projection and no engine running.
+    ''' </summary>
+    Public Sub idle()
+        start()
+        onUi(Sub()
+                 If ProjectionTools.projecting Then ProjectionTools.stopProjection()
+                 ProjectionTools.closeOP()
+             End Sub)
+        waitFor(Function() engineWindow() = IntPtr.Zero, False)
+    End Sub
+
+    Public Function engineWindow() As IntPtr
+        Return Tools.FindWindow(Nothing, "Projector Tray Icon42")
+    End Function
+
+    ''' <summary>
+    ''' The ';' fields that the newest running op4.exe was started with, or Nothing.
+    ''' </summary>
+    Public Function engineFields() As String()
+        For Each dir As String In Directory.GetDirectories("/proc").OrderByDescending(Function(d) File.GetCreationTime(d))
+            Try
+                Dim args() As String = File.ReadAllText(dir & "/cmdline").Split(ChrW(0))
+                Dim at As Integer = Array.FindIndex(args, Function(a) a.EndsWith("op4.exe"))
+                If at >= 0 Then Return String.Join(" ", args.Skip(at + 1)).Trim(ChrW(0), " "c).Split(";"c)
+            Catch ex As IOException
+            End Try
+        Next
+        Return Nothing
+    End Function
+
+    Private windows As New Dictionary(Of String, Form)
+
+    ''' <summary>
+    ''' Another application's window with this title, shown at this place; its X top-level window.
+    ''' </summary>
+    Public Function openWindow(ByVal title As String, ByVal bounds As Rectangle) As IntPtr
+        onUi(Sub()
+                 If Not windows.ContainsKey(title) OrElse windows(title).IsDisposed Then
+                     windows(title) = New Form With {.Text = title, .StartPosition = FormStartPosition.Manual}
+                 End If
+                 windows(title).Bounds = bounds
+                 windows(title).Show()
+             End Sub)
+        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero, False)
+        Return Tools.FindWindow(Nothing, title)
+    End Function
+
+    Public Function window(ByVal title As String) As Form
+        Return windows(title)
+    End Function
+
+    ''' <summary>
+    ''' Closes the message box with this title, as its close box does, once it shows.
+    ''' </summary>
+    Public Sub closeMessageBox(ByVal title As String)
+        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero, False)
+        Tools.PostMessage(Tools.FindWindow(Nothing, title), Tools.WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
+        waitFor(Function() Tools.FindWindow(Nothing, title) = IntPtr.Zero, False)
+    End Sub
+
+    Public Sub xdotool(ByVal args As String)
+        Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False}).WaitForExit()
     End Sub
 
     ''' <summary>
@@ -62,6 +129,13 @@ Public Module Room
 
     Public Sub onUi(ByVal action As Action)
         Tools.form1.Invoke(action)
+    End Sub
+
+    ''' <summary>
+    ''' For what waits for the user, as a menu does: the action goes on while this side goes on.
+    ''' </summary>
+    Public Sub onUiLater(ByVal action As Action)
+        Tools.form1.BeginInvoke(action)
     End Sub
 
     Public Function onUi(Of T)(ByVal f As Func(Of T)) As T

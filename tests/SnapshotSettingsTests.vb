@@ -38,9 +38,7 @@ Public Class SnapshotSettingsTests
 
     <Fact>
     Public Sub OkWithAnEmptyAutoNameIsRefused()
-        Room.send("sendRoomSettings", "7", Room.ROOM_NAME, "42", "127.0.0.1", "127.0.0.1", True, "100", "100", "800", "600", "80", False, True,
-                  "5", "1000", "5900", "5901", "kept", "1", False, False, False)
-        Room.waitFor(Function() Preferences.useInternalProjector)
+        Room.sendRoomSettings(True, True, "kept")
         Dim dialog As SettingsCapt = openDialog()
         Dim mark As Integer = Room.mark()
         Room.onUi(Sub()

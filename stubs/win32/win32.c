@@ -56,11 +56,14 @@ static Window topLevel(Display *d, Window w) {
     return w;
 }
 
+/* As GetWindowText does, the title and one NUL are written and the rest of buf is left alone. */
 static int nameOf(Display *d, Window w, char *buf, int max) {
     char *name = NULL;
     int n = 0;
-    if (XFetchName(d, w, &name) && name) {
-        strncpy(buf, name, max - 1); buf[max - 1] = 0; n = strlen(buf);
+    if (max > 0 && XFetchName(d, w, &name) && name) {
+        n = strlen(name);
+        if (n > max - 1) n = max - 1;
+        memcpy(buf, name, n); buf[n] = 0;
         XFree(name);
     }
     return n;
