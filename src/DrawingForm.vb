@@ -29,10 +29,10 @@ Public Class DrawingForm
     ''' Covers the projected region (selectedRegion) and shows, with the contour's pen.
     ''' </summary>
     Public Sub setPenOn()
+        Me.Show()
         Me.Bounds = Rectangle.FromLTRB(selectedRegion.left, selectedRegion.top, selectedRegion.right, selectedRegion.bottom)
         setPenColorAndThickness()
         clear()
-        Me.Show()
     End Sub
 
     ''' <summary>

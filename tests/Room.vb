@@ -104,12 +104,20 @@ Public Module Room
     End Function
 
     ''' <summary>
-    ''' Closes the message box with this title, as its close box does, once it shows.
+    ''' The newest window with this title that is not the Projector's own, once it shows.
+    ''' </summary>
+    Public Function messageBox(ByVal title As String) As IntPtr
+        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero And Tools.FindWindow(Nothing, title) <> Tools.GetParent(Tools.myHwnd), False)
+        Return Tools.FindWindow(Nothing, title)
+    End Function
+
+    ''' <summary>
+    ''' Closes the message box with this title as its close box does.
     ''' </summary>
     Public Sub closeMessageBox(ByVal title As String)
-        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero, False)
-        Tools.PostMessage(Tools.FindWindow(Nothing, title), Tools.WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
-        waitFor(Function() Tools.FindWindow(Nothing, title) = IntPtr.Zero, False)
+        Dim box As IntPtr = messageBox(title)
+        Tools.PostMessage(box, Tools.WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
+        waitFor(Function() Tools.FindWindow(Nothing, title) <> box, False)
     End Sub
 
     Public Sub xdotool(ByVal args As String)
