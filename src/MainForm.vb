@@ -29,6 +29,8 @@ Partial Public Class MainForm
     '   ON STARTUP:
     '''''''''''''''''''''''''
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Set first: a failed start closes the form, and projectorClosing reads form1.
+        Tools.form1 = Me
         Tools.addLog("--                                          --")
         Tools.addLog("***********************  NEW SESSION *********")
 
@@ -58,7 +60,6 @@ Partial Public Class MainForm
         Tools.myProjectingContourForm = New ContourForm
         Tools.myDraftingContourForm = New ContourForm
         Tools.myDrawingForm = New DrawingForm
-        Tools.form1 = Me
 
         Tools.myHwnd = Me.Handle
         Tools.desktopHwnd = Tools.GetEntireDesktopHwnd()

@@ -39,6 +39,31 @@ Public Class RoomBridgeTests
     End Sub
 
     <Fact>
+    Public Sub OperatorSettingsShowTheProjectionButtonsAndFindTheRoomsWindow()
+        Dim conference As IntPtr = Room.openWindow("Web Conference - " & Room.ROOM_NAME, New Rectangle(600, 50, 300, 200))
+        Tools.SCHWND = IntPtr.Zero
+        Room.sendRoomSettings(True)
+        Room.waitFor(Function() Tools.SCHWND = conference)
+        Assert.True(Room.onUi(Function() Tools.form1.projectWand.Visible And Tools.form1.projectFullScreenButton.Visible And
+                                         Tools.form1.projectRegionButton.Visible And Tools.form1.projectFromListButton.Visible And Tools.form1.TabControl1.Enabled))
+    End Sub
+
+    <Fact>
+    Public Sub AttendeeSettingsProjectThePrimaryMonitorTwoSecondsLater()
+        Room.idle()
+        Dim mark As Integer = Room.mark()
+        Dim sent As Date = Date.Now
+        Room.sendRoomSettings(False)
+        Room.waitForCall("onInitProjection", mark)
+        Assert.True(Date.Now - sent > TimeSpan.FromSeconds(1.5))
+        Room.waitForCall("red5OPReady", mark)
+        Assert.Equal(ProjectionTools.PRFS_MONITOR, ProjectionTools.projectFS)
+        Assert.Equal({"1", "1", "1"}, Room.engineFields().Skip(11))
+        Room.idle()
+        Room.sendRoomSettings(True)
+    End Sub
+
+    <Fact>
     Public Sub ShowYourselfPlacesTheProjectorWhereTheRoomSays()
         Room.send("showYourself")
         Room.waitFor(Function() Tools.form1.Visible AndAlso Tools.form1.Location = New Drawing.Point(Preferences.ProjectorX, Preferences.ProjectorY))
