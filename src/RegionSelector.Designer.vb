@@ -39,6 +39,7 @@ Partial Class RegionSelector
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.Name = "RegionSelector"
         Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "RegionSelector"
         Me.TopMost = True
         Me.ResumeLayout(False)

@@ -409,7 +409,8 @@ End Class
         ' Messages from the screen-sharing engine arrive as WM_USER + n, e.g. WM_USER + 1 = &H401.
         ' On WM_USER + 1, a set closingOldProj absorbs exactly one close message by clearing the
         ' flag. Otherwise the projection and all forms are closed.
-        If m.Msg = WM_USER + 1 Then
+        ' Mono's own mouse-enter message is also WM_USER + 1, but with a wParam; the close never has one.
+        If m.Msg = WM_USER + 1 And m.WParam = IntPtr.Zero Then
             If Not ProjectionTools.closingOldProj Then
                 ProjectionTools.closeOP(Nothing, Nothing)
                 form1.closeAll(Nothing, Nothing)

@@ -9,7 +9,6 @@ Imports System.Threading
 Public Module Room
     Public Const MOVIE As String = "/tmp/projector-tests.swf"
     Public Const ROOM_NAME As String = "Room42"
-    Public Const UPLOAD_PORT As Integer = 8089
     Private ui As Thread
     Private calls As New CallLog
     ''' <summary>
@@ -43,12 +42,12 @@ Public Module Room
     End Sub
 
     Public Sub sendRoomSettings(ByVal isOperator As Boolean, Optional ByVal internalProjector As Boolean = False, Optional ByVal autoName As String = "shot",
-                                Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False)
-        Dim uploadServer As String = "127.0.0.1:" & UPLOAD_PORT
+                                Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False,
+                                Optional ByVal uploadServer As String = "127.0.0.1:8089")
         send("sendRoomSettings", "7", ROOM_NAME, "42", "127.0.0.1", uploadServer, isOperator, "100", "100", "800", "600", "80", False, internalProjector,
              "5", "1000", "5900", "5901", autoName, "1", False, doAutoName, uploadImmediately)
         waitFor(Function() Preferences.roomID = 42 And Preferences.isOperator = isOperator And Preferences.useInternalProjector = internalProjector And
-                    Preferences.doAutoName = doAutoName And Preferences.autoName = autoName)
+                    Preferences.doAutoName = doAutoName And Preferences.autoName = autoName And Preferences.uploadServerIP = uploadServer)
     End Sub
 
     ''' <summary>
@@ -118,6 +117,16 @@ Public Module Room
         Dim box As IntPtr = messageBox(title)
         Tools.PostMessage(box, Tools.WM_CLOSE, IntPtr.Zero, IntPtr.Zero)
         waitFor(Function() Tools.FindWindow(Nothing, title) <> box, False)
+    End Sub
+
+    ''' <summary>
+    ''' Starts the upload page's stand-in on this port, saving under this folder, for this process's life.
+    ''' </summary>
+    Public Sub startUploadServer(ByVal port As Integer, ByVal folder As String)
+        Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(Room).Assembly.Location), "upload.exe")
+        Dim server As Process = Process.Start(New ProcessStartInfo("mono", exe & " " & port & " " & folder) With {.UseShellExecute = False})
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()
+        Threading.Thread.Sleep(1000)
     End Sub
 
     Public Sub xdotool(ByVal args As String)

@@ -20,6 +20,7 @@ Public Class SnapshotSettingsTests
         Dim dialog As SettingsCapt = openDialog()
         Dim mark As Integer = Room.mark()
         Room.onUi(Sub()
+                      dialog.capturePrimaryOnly.Checked = False
                       dialog.doAutoName.Checked = True
                       dialog.autoName.Text = "slide"
                       dialog.uploadImmediately.Checked = True
@@ -51,6 +52,22 @@ Public Class SnapshotSettingsTests
         Assert.False(Preferences.doAutoName)
         Assert.True(Room.onUi(Function() dialog.Visible))
         Room.onUi(Sub() dialog.Button1.PerformClick())
+        Room.sendRoomSettings(True)
+    End Sub
+
+    <Fact>
+    Public Sub CancelKeepsTheOldValues()
+        Room.sendRoomSettings(True, False, "kept")
+        Dim dialog As SettingsCapt = openDialog()
+        Room.onUi(Sub()
+                      dialog.doAutoName.Checked = True
+                      dialog.autoName.Text = "changed"
+                      dialog.capturePrimaryOnly.Checked = True
+                      dialog.Button1.PerformClick()
+                  End Sub)
+        Assert.False(Room.onUi(Function() dialog.Visible))
+        Assert.Equal("kept", Preferences.autoName)
+        Assert.False(Preferences.doAutoName Or Preferences.capturePrimaryOnly)
         Room.sendRoomSettings(True)
     End Sub
 End Class

@@ -32,9 +32,13 @@ Module Upload
         If String.IsNullOrEmpty(fileName) Then Return "0 no filename"
         Dim content() As Byte = filePart(request)
         If content Is Nothing Then Return "0 no file part"
-        Dim roomFolder As String = Path.Combine(folder, Path.GetFileName(room))
-        Directory.CreateDirectory(roomFolder)
-        File.WriteAllBytes(Path.Combine(roomFolder, Path.GetFileName(fileName)), content)
+        Try
+            Dim roomFolder As String = Path.Combine(folder, Path.GetFileName(room))
+            Directory.CreateDirectory(roomFolder)
+            File.WriteAllBytes(Path.Combine(roomFolder, Path.GetFileName(fileName)), content)
+        Catch ex As IOException
+            Return "0 could not save: " & ex.Message
+        End Try
         Return "1"
     End Function
 
