@@ -409,8 +409,9 @@ End Class
         ' Messages from the screen-sharing engine arrive as WM_USER + n, e.g. WM_USER + 1 = &H401.
         ' On WM_USER + 1, a set closingOldProj absorbs exactly one close message by clearing the
         ' flag. Otherwise the projection and all forms are closed.
-        ' Mono's own mouse-enter message is also WM_USER + 1, but with a wParam; the close never has one.
-        If m.Msg = WM_USER + 1 And m.WParam = IntPtr.Zero Then
+        ' Mono raises its own mouse-enter as WM_USER + 1 when the pointer comes onto this window; the
+        ' close is the one that comes while the pointer is elsewhere.
+        If m.Msg = WM_USER + 1 AndAlso form1 IsNot Nothing AndAlso Not form1.Bounds.Contains(Control.MousePosition) Then
             If Not ProjectionTools.closingOldProj Then
                 ProjectionTools.closeOP(Nothing, Nothing)
                 form1.closeAll(Nothing, Nothing)

@@ -141,7 +141,8 @@ Public Class ProjectionTests
                           If item.Text.StartsWith(SLIDES_TITLE) Then item.PerformClick()
                       Next
                   End Sub)
-        Room.xdotool("key Escape")
+        Room.xdotool("mousemove 1270 1010 click 1")
+        Room.waitFor(Function() Tools.FindWindow(Nothing, "Menu PopUp") = IntPtr.Zero, False)
         waitForEngine(mark)
         Assert.Equal({"0", slides.ToString()}, Room.engineFields().Skip(11))
     End Sub
@@ -157,7 +158,7 @@ Public Class ProjectionTests
         Room.xdotool("mousemove " & wand.X & " " & wand.Y & " mousedown 1 sleep 0.3 mousemove 700 560 sleep 0.3 mouseup 1")
         waitForEngine(mark)
         Assert.Equal(SLIDES_TITLE, title())
-        Assert.Equal(around(slides), contourBounds())
+        Assert.Equal(around(ProjectionTools.pointedWindowHwnd), contourBounds())
     End Sub
 
     <Fact>

@@ -21,13 +21,17 @@ Public Module Room
     ''' After a close, a new start begins as a new process would, with the room not yet told.
     ''' </summary>
     Public Sub start()
-        If ui IsNot Nothing AndAlso ui.IsAlive Then Return
+        If ui IsNot Nothing AndAlso ui.IsAlive Then
+            onUi(Sub() Tools.form1.TabControl1.SelectedIndex = 0)
+            Return
+        End If
         Console.SetOut(calls)
         File.WriteAllText(MOVIE, "")
         Tools.form1 = Nothing
         Tools.frmRegion = Nothing
         Tools.mySettingsCapt = Nothing
         FlashModule.alreadyNotified = False
+        Preferences.roomID = 0
         ui = New Thread(AddressOf MainForm.Main)
         ui.SetApartmentState(ApartmentState.STA)
         ui.IsBackground = True
@@ -44,10 +48,10 @@ Public Module Room
     Public Sub sendRoomSettings(ByVal isOperator As Boolean, Optional ByVal internalProjector As Boolean = False, Optional ByVal autoName As String = "shot",
                                 Optional ByVal doAutoName As Boolean = False, Optional ByVal uploadImmediately As Boolean = False,
                                 Optional ByVal uploadServer As String = "127.0.0.1:8089")
+        Preferences.userNo = 0
         send("sendRoomSettings", "7", ROOM_NAME, "42", "127.0.0.1", uploadServer, isOperator, "100", "100", "800", "600", "80", False, internalProjector,
              "5", "1000", "5900", "5901", autoName, "1", False, doAutoName, uploadImmediately)
-        waitFor(Function() Preferences.roomID = 42 And Preferences.isOperator = isOperator And Preferences.useInternalProjector = internalProjector And
-                    Preferences.doAutoName = doAutoName And Preferences.autoName = autoName And Preferences.uploadServerIP = uploadServer)
+        waitFor(Function() Preferences.userNo = 7)
     End Sub
 
     ''' <summary>

@@ -123,6 +123,8 @@ Public Class StopAndCloseTests
 
     <Fact>
     Public Sub EngineCloseMessageClosesTheProjector()
+        ' With the pointer on the Projector, WM_USER + 1 is Mono's mouse-enter.
+        Room.xdotool("mousemove 1270 1010")
         Dim absorbed As Boolean = ProjectionTools.closingOldProj
         If absorbed Then
             ' An old Projector's close was posted at start: the first close message is that one.
