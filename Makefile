@@ -6,10 +6,10 @@ CNX = x~!7~!rtmp://127.0.0.1/live~!127.0.0.1~!1935~!42
 UPLOAD_PORT = 8088
 export MONO_IOMAP = all
 
+# The tests build the Projector (and with it stubs/win32) and the upload stand-in; op4 then takes stubs/win32.
 build:
-	dotnet build stubs/op4/op4.vbproj
-	dotnet build stubs/upload/upload.vbproj
 	dotnet build tests/Projector.Tests.vbproj
+	dotnet build stubs/op4/op4.vbproj
 
 install: build
 	mkdir -p $(BASE)/graphics $(LOGS)
