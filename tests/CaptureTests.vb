@@ -15,7 +15,6 @@ Public Class CaptureTests
             serverStarted = True
         End If
         Room.idle()
-        Room.send("showYourself")
         Room.onUi(Sub() Tools.form1.TabControl1.SelectedIndex = 1)
     End Sub
 
@@ -34,6 +33,7 @@ Public Class CaptureTests
 
     Private Sub capture(ByVal button As Button, ByVal shot As Bitmap)
         Room.onUi(Sub()
+                      Tools.form1.thumbnail.Visible = False
                       CaptureTools.bmp = shot
                       button.PerformClick()
                   End Sub)
@@ -75,8 +75,7 @@ Public Class CaptureTests
     Public Sub CaptureWandCropsThePointedWindow()
         Room.openWindow("Report", New Rectangle(560, 430, 300, 200))
         Room.onUi(Sub() CaptureTools.bmp = screenshot(1280, 1024))
-        Dim wand As Drawing.Point = Room.onUi(Function() Tools.form1.captureWand.PointToScreen(New Drawing.Point(16, 16)))
-        Room.xdotool("mousemove " & wand.X & " " & wand.Y & " mousedown 1 sleep 0.3 mousemove 700 560 sleep 0.3 mouseup 1")
+        Room.dragWand(Tools.form1.captureWand, 700, 560)
         Dim r As ProjectionTools.RECT2
         Room.waitFor(Function() Tools.GetWindowRect(ProjectionTools.pointedWindowHwnd, r) <> 0 AndAlso
                          CaptureTools.bmp.Size = New Size(r.right - r.left, r.bottom - r.top))

@@ -135,27 +135,25 @@ Public Class ProjectionTests
         Dim slides As IntPtr = Room.openWindow(SLIDES_TITLE, New Rectangle(300, 300, 400, 300))
         Room.onUiLater(Sub() Tools.form1.projectFromListButton.PerformClick())
         Room.waitFor(Function() Tools.FindWindow(Nothing, "Menu PopUp") <> IntPtr.Zero, False)
+        Dim items As List(Of MenuItem) = Room.onUi(Function() Tools.form1.ApplicationMenu.MenuItems.Cast(Of MenuItem).ToList())
+        Dim index As Integer = items.FindIndex(Function(item) item.Text.StartsWith(SLIDES_TITLE))
+        Dim menu As ProjectionTools.RECT2
+        Tools.GetWindowRect(Tools.FindWindow(Nothing, "Menu PopUp"), menu)
         Dim mark As Integer = Room.mark()
-        Room.onUi(Sub()
-                      For Each item As MenuItem In Tools.form1.ApplicationMenu.MenuItems
-                          If item.Text.StartsWith(SLIDES_TITLE) Then item.PerformClick()
-                      Next
-                  End Sub)
-        Room.xdotool("mousemove 1270 1010 click 1")
-        Room.waitFor(Function() Tools.FindWindow(Nothing, "Menu PopUp") = IntPtr.Zero, False)
+        ' The items share the menu's height, one under the other.
+        Room.xdotool("mousemove " & menu.left + 20 & " " & CInt(menu.top + (index + 0.5) * (menu.bottom - menu.top) / items.Count) & " click 1")
         waitForEngine(mark)
+        Room.waitFor(Function() Tools.FindWindow(Nothing, "Menu PopUp") = IntPtr.Zero, False)
         Assert.Equal({"0", slides.ToString()}, Room.engineFields().Skip(11))
     End Sub
 
     <Fact>
     Public Sub WandDraggedOntoAWindowProjectsIt()
         Dim slides As IntPtr = Room.openWindow(SLIDES_TITLE, New Rectangle(500, 400, 400, 300))
-        Room.send("showYourself")
-        Dim wand As Drawing.Point = Room.onUi(Function() Tools.form1.projectWand.PointToScreen(New Drawing.Point(16, 16)))
         Dim mark As Integer = Room.mark()
         ' Once over the window the drafting contour covers it, and X has no see-through windows to
         ' point through, so the drop follows a single move.
-        Room.xdotool("mousemove " & wand.X & " " & wand.Y & " mousedown 1 sleep 0.3 mousemove 700 560 sleep 0.3 mouseup 1")
+        Room.dragWand(Tools.form1.projectWand, 700, 560)
         waitForEngine(mark)
         Assert.Equal(SLIDES_TITLE, title())
         Assert.Equal(around(ProjectionTools.pointedWindowHwnd), contourBounds())
@@ -174,9 +172,10 @@ Public Class ProjectionTests
         Room.onUi(Sub() Room.window(SLIDES_TITLE).Size = New Size(450, 320))
         Threading.Thread.Sleep(400)
         Room.onUi(Sub() Room.window(SLIDES_TITLE).Size = New Size(500, 340))
+        Dim resized As String = Room.waitForCall("red5ProjectedWindowResized", mark)
         Dim r As ProjectionTools.RECT2
         Tools.GetWindowRect(slides, r)
-        Assert.Contains("<number>" & r.right - r.left & "</number><number>" & r.bottom - r.top & "</number>", Room.waitForCall("red5ProjectedWindowResized", mark))
+        Assert.Contains("<number>" & r.right - r.left & "</number><number>" & r.bottom - r.top & "</number>", resized)
         Threading.Thread.Sleep(1500)
         Assert.Equal(1, Room.callsSince("red5ProjectedWindowResized", mark))
         Assert.True(Room.callsSince("red5ReprojectingWindow_Pause", mark) >= 2)

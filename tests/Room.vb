@@ -55,14 +55,18 @@ Public Module Room
     End Sub
 
     ''' <summary>
-    ''' The Projector started, with no projection and no engine running.
+    ''' The Projector started, with no projection, no contour and no engine running: what a projection
+    ''' left is stopped with the STOP button, and the region form is cancelled.
     ''' </summary>
     Public Sub idle()
         start()
         onUi(Sub()
-                 If ProjectionTools.projecting Then ProjectionTools.stopProjection()
+                 If Tools.form1.stopProjectionButton.Visible Then Tools.form1.stopProjectionButton.PerformClick()
+                 If Tools.frmRegion IsNot Nothing AndAlso Tools.frmRegion.Visible Then Tools.frmRegion.btnCancel.PerformClick()
                  ProjectionTools.closeOP()
              End Sub)
+        send("showYourself")
+        waitFor(Function() Tools.form1.Location = New Drawing.Point(Preferences.ProjectorX, Preferences.ProjectorY))
         waitFor(Function() engineWindow() = IntPtr.Zero, False)
     End Sub
 
@@ -131,6 +135,22 @@ Public Module Room
         Dim server As Process = Process.Start(New ProcessStartInfo("mono", exe & " " & port & " " & folder) With {.UseShellExecute = False})
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()
         Threading.Thread.Sleep(1000)
+    End Sub
+
+    ''' <summary>
+    ''' Drags the wand onto the point, waiting for the Projector to take the press and the move.
+    ''' </summary>
+    Public Sub dragWand(ByVal wand As PictureBox, ByVal x As Integer, ByVal y As Integer)
+        ProjectionTools.pointedWindowHwnd = IntPtr.Zero
+        Dim start As Drawing.Point = onUi(Function() wand.PointToScreen(New Drawing.Point(16, 16)))
+        xdotool("mousemove " & start.X & " " & start.Y & " mousedown 1")
+        waitFor(Function() ProjectionTools.mouseIsDown)
+        Try
+            xdotool("mousemove " & x & " " & y)
+            waitFor(Function() ProjectionTools.pointedWindowHwnd <> IntPtr.Zero)
+        Finally
+            xdotool("mouseup 1")
+        End Try
     End Sub
 
     Public Sub xdotool(ByVal args As String)
