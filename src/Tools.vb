@@ -330,7 +330,7 @@ End Class
     Public Sub prepareToEnd()
         ProjectionTools.endIt = True
         ProjectionTools.stopProjection()
-        form1.BeginInvoke(New MethodInvoker(AddressOf form1.closeAll))
+        form1.BeginInvoke(New MethodInvoker(AddressOf form1.Close))
     End Sub
 
     Public Sub createVersionText()
