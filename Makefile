@@ -5,6 +5,7 @@ LOGS = /usr/share/dalraFen/projector
 CNX = x~!7~!rtmp://127.0.0.1/live~!127.0.0.1~!1935~!42
 UPLOAD_PORT = 8088
 export MONO_IOMAP = all
+export BROWSER = $(CURDIR)/stubs/browser
 
 # The tests build the Projector (and with it stubs/win32) and the upload stand-in; op4 then takes stubs/win32.
 build:

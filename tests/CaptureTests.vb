@@ -1,11 +1,12 @@
 Imports System.IO
 
 ''' <summary>
-''' The capture tab. Ctrl+PrintScreen can't reach the X server, so each capture is a bitmap drawn here
-''' and left in CaptureTools.bmp, which endCaptureScreen keeps when the clipboard has no image.
+''' The capture tab. Each capture takes a known picture that is shown on the screen, through the
+''' Ctrl+PrintScreen stand-in.
 ''' </summary>
 Public Class CaptureTests
     Private Const UPLOADS As String = "/tmp/projector-tests-uploads"
+    Private Shared ReadOnly SCREEN As New Rectangle(0, 0, 1280, 1024)
     Private Shared serverStarted As Boolean
 
     Public Sub New()
@@ -15,78 +16,93 @@ Public Class CaptureTests
             serverStarted = True
         End If
         Room.idle()
-        Room.onUi(Sub() Tools.form1.TabControl1.SelectedIndex = 1)
-    End Sub
-
-    ''' <summary>
-    ''' A capture of this size: the screen in four coloured quarters.
-    ''' </summary>
-    Private Function screenshot(ByVal width As Integer, ByVal height As Integer) As Bitmap
-        Dim shot As New Bitmap(width, height)
-        Using g As Graphics = Graphics.FromImage(shot)
-            g.Clear(Color.Red)
-            g.FillRectangle(Brushes.Blue, width \ 2, 0, width, height)
-            g.FillRectangle(Brushes.Yellow, 0, height \ 2, width \ 2, height)
-        End Using
-        Return shot
-    End Function
-
-    Private Sub capture(ByVal button As Button, ByVal shot As Bitmap)
         Room.onUi(Sub()
+                      Tools.form1.TabControl1.SelectedIndex = 1
                       Tools.form1.thumbnail.Visible = False
-                      CaptureTools.bmp = shot
-                      button.PerformClick()
                   End Sub)
     End Sub
 
-    Private Sub waitForThumbnail(ByVal width As Integer, ByVal height As Integer)
-        Room.waitFor(Function() Tools.form1.Visible AndAlso Tools.form1.thumbnail.Visible AndAlso Tools.form1.thumbnail.Size = New Size(width, height))
+    ''' <summary>
+    ''' A borderless window on top at these bounds: red, with its right half blue and its bottom left quarter yellow.
+    ''' </summary>
+    Private Function showPicture(ByVal bounds As Rectangle) As Form
+        Dim picture As Form = Room.onUi(Function() New Form With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual,
+                                                                  .Bounds = bounds, .TopMost = True, .BackColor = Color.Red})
+        AddHandler picture.Paint, Sub(sender, e)
+                                      e.Graphics.FillRectangle(Brushes.Blue, bounds.Width \ 2, 0, bounds.Width, bounds.Height)
+                                      e.Graphics.FillRectangle(Brushes.Yellow, 0, bounds.Height \ 2, bounds.Width \ 2, bounds.Height)
+                                  End Sub
+        Room.onUi(Sub() picture.Show())
+        Threading.Thread.Sleep(500)
+        Return picture
+    End Function
+
+    Private Sub assertPicture(ByVal shot As Bitmap)
+        Assert.Equal(Color.Red.ToArgb(), shot.GetPixel(10, 10).ToArgb())
+        Assert.Equal(Color.Blue.ToArgb(), shot.GetPixel(shot.Width - 10, 10).ToArgb())
+        Assert.Equal(Color.Yellow.ToArgb(), shot.GetPixel(10, shot.Height - 10).ToArgb())
+    End Sub
+
+    ''' <summary>
+    ''' Clicks the full-screen capture over the picture on the whole screen and waits for the thumbnail.
+    ''' </summary>
+    Private Sub captureFullScreen()
+        Dim picture As Form = showPicture(SCREEN)
+        Try
+            Room.onUi(Sub() Tools.form1.captureFullScreen.PerformClick())
+            Room.waitFor(Function() Tools.form1.Visible AndAlso Tools.form1.thumbnail.Visible AndAlso Tools.form1.thumbnail.Size = New Size(130, 104))
+        Finally
+            Room.onUi(Sub() picture.Close())
+        End Try
     End Sub
 
     <Fact>
     Public Sub CaptureShowsAThumbnailThatOpensTheImageAtActualSize()
-        Dim shot As Bitmap = screenshot(640, 480)
-        capture(Tools.form1.captureFullScreen, shot)
-        waitForThumbnail(130, 98)
+        captureFullScreen()
+        Room.onUi(Sub() assertPicture(CaptureTools.bmp))
         Dim thumbnail As Drawing.Point = Room.onUi(Function() Tools.form1.thumbnail.PointToScreen(New Drawing.Point(60, 40)))
         Room.xdotool("mousemove " & thumbnail.X & " " & thumbnail.Y & " click 1")
         Room.waitFor(Function() Application.OpenForms.OfType(Of ImagePreviewForm).Any(Function(f) f.Visible))
         Room.onUi(Sub()
                       Dim preview As ImagePreviewForm = Application.OpenForms.OfType(Of ImagePreviewForm).First()
-                      Assert.Same(shot, preview.image.Image)
-                      Assert.Equal(New Size(640, 480), preview.ClientSize)
+                      Assert.Same(CaptureTools.bmp, preview.image.Image)
+                      Assert.Equal(SCREEN.Size, preview.image.Size)
                       preview.Close()
                   End Sub)
     End Sub
 
     <Fact>
     Public Sub CaptureRegionCropsTheDraggedRectangle()
-        capture(Tools.form1.captureRegionButton, screenshot(1280, 1024))
-        Room.waitFor(Function() Tools.myRegionSelector.Visible)
+        Dim picture As Form = showPicture(SCREEN)
+        Try
+            Room.onUi(Sub() Tools.form1.captureRegionButton.PerformClick())
+            Room.waitFor(Function() Tools.myRegionSelector.Visible)
+        Finally
+            Room.onUi(Sub() picture.Close())
+        End Try
         Room.xdotool("mousemove 600 480 mousedown 1 mousemove 700 550 mousemove 800 580 mouseup 1")
         Room.waitFor(Function() CaptureTools.bmp.Size = New Size(200, 100))
         Assert.Equal(Color.Red.ToArgb(), CaptureTools.bmp.GetPixel(10, 10).ToArgb())
         Assert.Equal(Color.Blue.ToArgb(), CaptureTools.bmp.GetPixel(150, 10).ToArgb())
         Assert.Equal(Color.Yellow.ToArgb(), CaptureTools.bmp.GetPixel(10, 90).ToArgb())
-        waitForThumbnail(130, 65)
+        Room.waitFor(Function() Tools.form1.Visible AndAlso Tools.form1.thumbnail.Size = New Size(130, 65))
     End Sub
 
     <Fact>
     Public Sub CaptureWandCropsThePointedWindow()
-        Room.openWindow("Report", New Rectangle(560, 430, 300, 200))
-        Room.onUi(Sub() CaptureTools.bmp = screenshot(1280, 1024))
-        Room.dragWand(Tools.form1.captureWand, 700, 560)
-        Dim r As ProjectionTools.RECT2
-        Room.waitFor(Function() Tools.GetWindowRect(ProjectionTools.pointedWindowHwnd, r) <> 0 AndAlso
-                         CaptureTools.bmp.Size = New Size(r.right - r.left, r.bottom - r.top))
-        Assert.Equal(Color.Red.ToArgb(), CaptureTools.bmp.GetPixel(640 - r.left - 1, 512 - r.top - 1).ToArgb())
-        Assert.Equal(Color.Blue.ToArgb(), CaptureTools.bmp.GetPixel(640 - r.left + 1, 512 - r.top - 1).ToArgb())
+        Dim picture As Form = showPicture(New Rectangle(560, 430, 300, 200))
+        Try
+            Room.dragWand(Tools.form1.captureWand, 700, 560)
+            Room.waitFor(Function() CaptureTools.bmp IsNot Nothing AndAlso CaptureTools.bmp.Size = New Size(300, 200))
+            Room.onUi(Sub() assertPicture(CaptureTools.bmp))
+        Finally
+            Room.onUi(Sub() picture.Close())
+        End Try
     End Sub
 
     <Fact>
     Public Sub UploadSendsTheNamedSnapshotAndTellsTheRoom()
-        capture(Tools.form1.captureFullScreen, screenshot(640, 480))
-        waitForThumbnail(130, 98)
+        captureFullScreen()
         Dim mark As Integer = Room.mark()
         Room.onUi(Sub() Tools.form1.uploadButton.PerformClick())
         Assert.Equal("Upload", Room.onUi(Function() Tools.form1.uploadButton.Text))
@@ -101,6 +117,9 @@ Public Class CaptureTests
         Assert.Contains("<string>notes.jpg</string><number>" & local & "</number><true/>", Room.waitForCall("announceFileUploaded", mark))
         Room.waitForCall("setCaptureSettings", mark)
         Assert.Equal(local, New FileInfo(UPLOADS & "/42/notes.jpg").Length)
+        Using saved As New Bitmap(UPLOADS & "/42/notes.jpg")
+            Assert.Equal(SCREEN.Size, saved.Size)
+        End Using
         Assert.Equal("File Sent", Room.onUi(Function() Tools.form1.uploadButton.Text))
         Assert.Equal(counter, Preferences.autoNameCounter)
         Assert.Equal(1, Room.callsSince("announceFileUploaded", mark))
@@ -109,8 +128,7 @@ Public Class CaptureTests
     <Fact>
     Public Sub ARefusedUploadResetsTheButtonAndReportsIt()
         Room.sendRoomSettings(True, True, uploadServer:="127.0.0.1:8090")
-        capture(Tools.form1.captureFullScreen, screenshot(640, 480))
-        waitForThumbnail(130, 98)
+        captureFullScreen()
         Dim mark As Integer = Room.mark()
         Room.onUi(Sub()
                       Tools.form1.captureFilename.Text = "refused"
@@ -128,7 +146,7 @@ Public Class CaptureTests
         Room.sendRoomSettings(True, autoName:="slide", doAutoName:=True, uploadImmediately:=True)
         Dim counter As Integer = Preferences.autoNameCounter
         Dim mark As Integer = Room.mark()
-        capture(Tools.form1.captureFullScreen, screenshot(640, 480))
+        captureFullScreen()
         Assert.Contains("<string>slide" & counter & ".jpg</string>", Room.waitForCall("announceFileUploaded", mark))
         Assert.Contains("<string>slide</string><number>" & counter + 1 & "</number>", Room.waitForCall("setCaptureSettings", mark))
         Assert.True(File.Exists(UPLOADS & "/42/slide" & counter & ".jpg"))

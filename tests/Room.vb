@@ -132,7 +132,7 @@ Public Module Room
     ''' </summary>
     Public Sub startUploadServer(ByVal port As Integer, ByVal folder As String)
         Dim exe As String = Path.Combine(Path.GetDirectoryName(GetType(Room).Assembly.Location), "upload.exe")
-        Dim server As Process = Process.Start(New ProcessStartInfo("mono", exe & " " & port & " " & folder) With {.UseShellExecute = False})
+        Dim server As Diagnostics.Process = Process.Start(New ProcessStartInfo("mono", exe & " " & port & " " & folder) With {.UseShellExecute = False})
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() server.Kill()
         Threading.Thread.Sleep(1000)
     End Sub

@@ -4,7 +4,7 @@ Imports System.IO
 ''' The Projector started as its own process with the room's command line, playing baseDir's movie.
 ''' </summary>
 Public Class StartTests
-    Private Function startProjector(ByVal ParamArray args() As String) As Process
+    Private Function startProjector(ByVal ParamArray args() As String) As Diagnostics.Process
         File.WriteAllText(Tools.baseDir & "projector.swf", "")
         Dim exe As String = GetType(MainForm).Assembly.Location
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")))
@@ -16,7 +16,7 @@ Public Class StartTests
     ''' <summary>
     ''' The "Error" box that the started Projector shows; closing it lets the Projector close.
     ''' </summary>
-    Private Sub assertErrorThenClose(ByVal projector As Process, ByVal timeoutMs As Integer)
+    Private Sub assertErrorThenClose(ByVal projector As Diagnostics.Process, ByVal timeoutMs As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(timeoutMs)
         While Tools.FindWindow(Nothing, "Error") = IntPtr.Zero
             Assert.True(Date.Now < until And Not projector.HasExited, "No error was shown.")
@@ -29,7 +29,7 @@ Public Class StartTests
 
     <Fact>
     Public Sub WithoutAConnectionStringItErrorsAndCloses()
-        Using projector As Process = startProjector()
+        Using projector As Diagnostics.Process = startProjector()
             assertErrorThenClose(projector, 5000)
         End Using
     End Sub
@@ -37,7 +37,7 @@ Public Class StartTests
     <Fact>
     Public Sub WithoutRoomSettingsTenSecondsAfterStartItErrorsAndCloses()
         Dim started As Date = Date.Now
-        Using projector As Process = startProjector("x~!7~!rtmp://127.0.0.1/live~!127.0.0.1~!1935~!42")
+        Using projector As Diagnostics.Process = startProjector("x~!7~!rtmp://127.0.0.1/live~!127.0.0.1~!1935~!42")
             assertErrorThenClose(projector, 15000)
         End Using
         Assert.True(Date.Now - started > TimeSpan.FromSeconds(10))

@@ -24,7 +24,7 @@ Public Class StopAndCloseTests
     End Sub
 
     Private Function notice() As String
-        Return Room.onUi(Function() If(Tools.form1.notificationLabel.Visible, Tools.form1.notificationLabel.Text, ""))
+        Return Room.onUi(Function() If(Tools.form1.notificationLabel.Visible, Tools.form1.notificationLabel.Text.TrimEnd(ChrW(0), " "c), ""))
     End Function
 
     Private Function closed() As Boolean
@@ -80,14 +80,20 @@ Public Class StopAndCloseTests
     End Sub
 
     <Fact>
-    Public Sub ProjectionInterruptedAndTheEnginesFocusMessagesShowInTheNotice()
-        projecting()
+    Public Sub ProjectionInterruptedAndTheProjectedWindowsFocusShowInTheNotice()
+        Dim slides As IntPtr = Room.openWindow("Slides", New Rectangle(300, 300, 400, 300))
+        Dim notes As IntPtr = Room.openWindow("Notes", New Rectangle(800, 300, 200, 200))
+        Dim mark As Integer = Room.mark()
+        Room.send("projectApplication", slides.ToInt32().ToString())
+        Room.waitForCall("red5OPReady", mark)
+        Room.send("projectionStarted")
+        Room.waitFor(Function() notice() = "Showing: Slides")
         Room.send("projectionInterrupted")
         Room.waitFor(Function() notice() = "Projection interrupted. reconnecting...")
-        Tools.PostMessage(Tools.myHwnd, Tools.WM_USER + 6, IntPtr.Zero, IntPtr.Zero)
+        Tools.SetForegroundWindow(notes)
         Room.waitFor(Function() notice() = "Projection suspended - window not in focus")
-        Tools.PostMessage(Tools.myHwnd, Tools.WM_USER + 7, IntPtr.Zero, IntPtr.Zero)
-        Room.waitFor(Function() notice() = "Showing: Desktop")
+        Tools.SetForegroundWindow(slides)
+        Room.waitFor(Function() notice() = "Showing: Slides")
     End Sub
 
     <Fact>

@@ -1,7 +1,8 @@
 ' STAND-IN for op4.exe, the screen-sharing engine, which can't be had here. It takes startOP's one
 ' argument of ';' fields and prints them, shows the window "Projector Tray Icon<roomID>" that
 ' sendMsgToOP looks for, tells the Projector it is ready (WM_USER+11), reports moves (WM_USER+10)
-' and resizes (WM_USER+9) of a projected window, prints each message it takes, and closes on 16.
+' and resizes (WM_USER+9) of a projected window and when its top-level window loses (WM_USER+6) and
+' regains (WM_USER+7) the input focus, prints each message it takes, and closes on 16.
 Module Op4
     Public Const WM_USER As Integer = &H400
     Public Const SET_ERROR As Integer = 1037
@@ -15,6 +16,8 @@ Module Op4
 
     Public Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Long, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Long
     Public Declare Function GetWindowRect Lib "user32" (ByVal hwnd As IntPtr, ByRef lpRect As RECT) As Long
+    Public Declare Function GetForegroundWindow Lib "user32" () As IntPtr
+    Public Declare Function IsChild Lib "user32" (ByVal hWndParent As IntPtr, ByVal hwnd As IntPtr) As Long
 
     Public Sub Main(ByVal args() As String)
         Dim fields() As String = String.Join(" ", args).Split(";"c)
@@ -33,6 +36,7 @@ Module Op4
         ''' </summary>
         Private watched As IntPtr
         Private lastRect As RECT
+        Private inFocus As Boolean
         Private WithEvents watch As New Timer()
 
         Public Sub New(ByVal fields() As String)
@@ -47,6 +51,7 @@ Module Op4
 
         Private Sub follow(ByVal hwnd As IntPtr)
             watched = hwnd
+            inFocus = True
             GetWindowRect(watched, lastRect)
         End Sub
 
@@ -67,6 +72,11 @@ Module Op4
                 PostMessage(projector, WM_USER + 10, IntPtr.Zero, IntPtr.Zero)
             End If
             lastRect = r
+            Dim foreground As IntPtr = GetForegroundWindow()
+            If inFocus <> (foreground = watched OrElse IsChild(foreground, watched) <> 0) Then
+                inFocus = Not inFocus
+                PostMessage(projector, If(inFocus, WM_USER + 7, WM_USER + 6), IntPtr.Zero, IntPtr.Zero)
+            End If
         End Sub
 
         ''' <summary>

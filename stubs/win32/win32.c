@@ -246,6 +246,16 @@ long SetForegroundWindow(Window w) {
     return end(1);
 }
 
+/* The top-level window that holds the input focus. Where the focus follows the pointer (PointerRoot,
+ * as on a bare Xvfb), the top-level window under the pointer; 0 where there is none. */
+long GetForegroundWindow(void) {
+    Display *d = display(); Window focus = 0, root, child = 0; int revert, x, y, wx, wy; unsigned int mask;
+    begin();
+    XGetInputFocus(d, &focus, &revert);
+    if (focus == PointerRoot) focus = XQueryPointer(d, DefaultRootWindow(d), &root, &child, &x, &y, &wx, &wy, &mask) ? child : 0;
+    return end(focus && focus != DefaultRootWindow(d) ? topLevel(d, focus) : 0);
+}
+
 /* Without a window manager this acts as one: minimise unmaps and marks iconic, restore maps back. */
 long ShowWindow(Window w, long cmd) {
     Display *d = display(); Window top; XWindowAttributes a; long wasVisible = 0;
