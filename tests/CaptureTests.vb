@@ -23,9 +23,10 @@ Public Class CaptureTests
     End Sub
 
     ''' <summary>
-    ''' A borderless window on top at these bounds: red, with its right half blue and its bottom left quarter yellow.
+    ''' Shows a borderless window on top at these bounds, red with its right half blue and its bottom left
+    ''' quarter yellow, starts the capture over it and closes it once the capture is ready.
     ''' </summary>
-    Private Function showPicture(ByVal bounds As Rectangle) As Form
+    Private Sub captureOver(ByVal bounds As Rectangle, ByVal start As Action, ByVal ready As Func(Of Boolean))
         Dim picture As Form = Room.onUi(Function() New Form With {.FormBorderStyle = FormBorderStyle.None, .StartPosition = FormStartPosition.Manual,
                                                                   .Bounds = bounds, .TopMost = True, .BackColor = Color.Red})
         AddHandler picture.Paint, Sub(sender, e)
@@ -34,8 +35,13 @@ Public Class CaptureTests
                                   End Sub
         Room.onUi(Sub() picture.Show())
         Threading.Thread.Sleep(500)
-        Return picture
-    End Function
+        Try
+            start()
+            Room.waitFor(ready)
+        Finally
+            Room.onUi(Sub() picture.Close())
+        End Try
+    End Sub
 
     Private Sub assertPicture(ByVal shot As Bitmap)
         Assert.Equal(Color.Red.ToArgb(), shot.GetPixel(10, 10).ToArgb())
@@ -47,13 +53,8 @@ Public Class CaptureTests
     ''' Clicks the full-screen capture over the picture on the whole screen and waits for the thumbnail.
     ''' </summary>
     Private Sub captureFullScreen()
-        Dim picture As Form = showPicture(SCREEN)
-        Try
-            Room.onUi(Sub() Tools.form1.captureFullScreen.PerformClick())
-            Room.waitFor(Function() Tools.form1.Visible AndAlso Tools.form1.thumbnail.Visible AndAlso Tools.form1.thumbnail.Size = New Size(130, 104))
-        Finally
-            Room.onUi(Sub() picture.Close())
-        End Try
+        captureOver(SCREEN, Sub() Room.onUi(Sub() Tools.form1.captureFullScreen.PerformClick()),
+                    Function() Tools.form1.Visible AndAlso Tools.form1.thumbnail.Visible AndAlso Tools.form1.thumbnail.Size = New Size(130, 104))
     End Sub
 
     <Fact>
@@ -73,13 +74,7 @@ Public Class CaptureTests
 
     <Fact>
     Public Sub CaptureRegionCropsTheDraggedRectangle()
-        Dim picture As Form = showPicture(SCREEN)
-        Try
-            Room.onUi(Sub() Tools.form1.captureRegionButton.PerformClick())
-            Room.waitFor(Function() Tools.myRegionSelector.Visible)
-        Finally
-            Room.onUi(Sub() picture.Close())
-        End Try
+        captureOver(SCREEN, Sub() Room.onUi(Sub() Tools.form1.captureRegionButton.PerformClick()), Function() Tools.myRegionSelector.Visible)
         Room.xdotool("mousemove 600 480 mousedown 1 mousemove 700 550 mousemove 800 580 mouseup 1")
         Room.waitFor(Function() CaptureTools.bmp.Size = New Size(200, 100))
         Assert.Equal(Color.Red.ToArgb(), CaptureTools.bmp.GetPixel(10, 10).ToArgb())
@@ -90,14 +85,9 @@ Public Class CaptureTests
 
     <Fact>
     Public Sub CaptureWandCropsThePointedWindow()
-        Dim picture As Form = showPicture(New Rectangle(560, 430, 300, 200))
-        Try
-            Room.dragWand(Tools.form1.captureWand, 700, 560)
-            Room.waitFor(Function() CaptureTools.bmp IsNot Nothing AndAlso CaptureTools.bmp.Size = New Size(300, 200))
-            Room.onUi(Sub() assertPicture(CaptureTools.bmp))
-        Finally
-            Room.onUi(Sub() picture.Close())
-        End Try
+        captureOver(New Rectangle(560, 430, 300, 200), Sub() Room.dragWand(Tools.form1.captureWand, 700, 560),
+                    Function() CaptureTools.bmp IsNot Nothing AndAlso CaptureTools.bmp.Size = New Size(300, 200))
+        Room.onUi(Sub() assertPicture(CaptureTools.bmp))
     End Sub
 
     <Fact>

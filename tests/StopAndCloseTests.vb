@@ -7,11 +7,11 @@ Public Class StopAndCloseTests
     End Sub
 
     ''' <summary>
-    ''' A full-screen projection that the engine and the room have started.
+    ''' A full-screen projection, or one of this window, that the engine and the room have started.
     ''' </summary>
-    Private Sub projecting()
+    Private Sub projecting(Optional ByVal window As IntPtr = Nothing)
         Dim mark As Integer = Room.mark()
-        Room.send("projectFullScreen")
+        If window = IntPtr.Zero Then Room.send("projectFullScreen") Else Room.send("projectApplication", window.ToInt32().ToString())
         Room.waitForCall("red5OPReady", mark)
         Room.send("projectionStarted")
         Room.waitFor(Function() ProjectionTools.projecting)
@@ -83,10 +83,7 @@ Public Class StopAndCloseTests
     Public Sub ProjectionInterruptedAndTheProjectedWindowsFocusShowInTheNotice()
         Dim slides As IntPtr = Room.openWindow("Slides", New Rectangle(300, 300, 400, 300))
         Dim notes As IntPtr = Room.openWindow("Notes", New Rectangle(800, 300, 200, 200))
-        Dim mark As Integer = Room.mark()
-        Room.send("projectApplication", slides.ToInt32().ToString())
-        Room.waitForCall("red5OPReady", mark)
-        Room.send("projectionStarted")
+        projecting(slides)
         Room.waitFor(Function() notice() = "Showing: Slides")
         Room.send("projectionInterrupted")
         Room.waitFor(Function() notice() = "Projection interrupted. reconnecting...")
