@@ -134,7 +134,7 @@ Public Class ProjectionTests
     Public Sub ProjectFromListMenuProjectsTheChosenWindow()
         Dim slides As IntPtr = Room.openWindow(SLIDES_TITLE, New Rectangle(300, 300, 400, 300))
         Room.onUiLater(Sub() Tools.form1.projectFromListButton.PerformClick())
-        Room.waitFor(Function() Tools.FindWindow(Nothing, "Menu PopUp") <> IntPtr.Zero, False)
+        Room.waitFor(Function() Room.shown(Tools.FindWindow(Nothing, "Menu PopUp")), False)
         Dim items As List(Of MenuItem) = Room.onUi(Function() Tools.form1.ApplicationMenu.MenuItems.Cast(Of MenuItem).ToList())
         Dim index As Integer = items.FindIndex(Function(item) item.Text.StartsWith(SLIDES_TITLE))
         Dim menu As ProjectionTools.RECT2

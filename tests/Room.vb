@@ -102,8 +102,15 @@ Public Module Room
                  windows(title).Bounds = bounds
                  windows(title).Show()
              End Sub)
-        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero, False)
+        waitFor(Function() shown(Tools.FindWindow(Nothing, title)), False)
         Return Tools.FindWindow(Nothing, title)
+    End Function
+
+    ''' <summary>
+    ''' Whether X has mapped this window, so that it can be clicked and take the focus.
+    ''' </summary>
+    Public Function shown(ByVal hwnd As IntPtr) As Boolean
+        Return (Tools.GetWindowLong(hwnd, Tools.GWL_STYLE) And Tools.WS_VISIBLE) <> 0
     End Function
 
     Public Function window(ByVal title As String) As Form
@@ -111,10 +118,10 @@ Public Module Room
     End Function
 
     ''' <summary>
-    ''' The newest window with this title that is not the Projector's own, once it shows.
+    ''' The newest window with this title that is not the Projector's own, once it is mapped.
     ''' </summary>
     Public Function messageBox(ByVal title As String) As IntPtr
-        waitFor(Function() Tools.FindWindow(Nothing, title) <> IntPtr.Zero And Tools.FindWindow(Nothing, title) <> Tools.GetParent(Tools.myHwnd), False)
+        waitFor(Function() shown(Tools.FindWindow(Nothing, title)) And Tools.FindWindow(Nothing, title) <> Tools.GetParent(Tools.myHwnd), False)
         Return Tools.FindWindow(Nothing, title)
     End Function
 

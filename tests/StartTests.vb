@@ -18,7 +18,7 @@ Public Class StartTests
     ''' </summary>
     Private Sub assertErrorThenClose(ByVal projector As Diagnostics.Process, ByVal timeoutMs As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(timeoutMs)
-        While Tools.FindWindow(Nothing, "Error") = IntPtr.Zero
+        While Not Room.shown(Tools.FindWindow(Nothing, "Error"))
             Assert.True(Date.Now < until And Not projector.HasExited, "No error was shown.")
             Threading.Thread.Sleep(100)
         End While
