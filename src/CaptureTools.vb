@@ -9,7 +9,7 @@ Module CaptureTools
     ''' Fields are marshalled in declared order, so keep that order. cbSize must hold the
     ''' structure's size before GetMonitorInfo reads it.
     ''' </summary>
-    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Auto)> _
+    <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, CharSet:=Runtime.InteropServices.CharSet.Ansi)> _
     Public Structure MONITORINFOEX
 
         Public cbSize As Integer
@@ -137,21 +137,24 @@ Module CaptureTools
         Dim y As Object = selectedRegion.top
         Dim cw As Object = selectedRegion.right - selectedRegion.left
         Dim ch As Object = selectedRegion.bottom - selectedRegion.top
-        ' Any exception, such as a zero-size region that Bitmap rejects, ends the crop silently:
-        ' bmp keeps the full capture and no preview appears.
+        ' Any exception, such as a zero-size region that Bitmap rejects, ends the crop: bmp keeps
+        ' the full capture, no preview appears, and the form comes back with the error.
         Try
 
 
             Dim destRect As Rectangle = New Rectangle(x, y, cw, ch)
             Dim patio2 As Bitmap = New Bitmap(destRect.Width, destRect.Height, bmp.PixelFormat)
-            Dim g As Graphics = Graphics.FromImage(patio2)
-            Dim sourceRect As Rectangle = New Rectangle(0, 0, cw, ch)
-            ' destRect is the area read from bmp, and sourceRect is where it lands in patio2, at
-            ' 0,0.
-            g.DrawImage(bmp, sourceRect, destRect.X, destRect.Y, destRect.Width, destRect.Height, GraphicsUnit.Pixel)
+            Using g As Graphics = Graphics.FromImage(patio2)
+                Dim sourceRect As Rectangle = New Rectangle(0, 0, cw, ch)
+                ' destRect is the area read from bmp, and sourceRect is where it lands in patio2, at
+                ' 0,0.
+                g.DrawImage(bmp, sourceRect, destRect.X, destRect.Y, destRect.Width, destRect.Height, GraphicsUnit.Pixel)
+            End Using
             bmp = patio2
             imagePreviewShow(True)
         Catch ex As Exception
+            form1.Show()
+            displayError(SnapshotError.ERROR_TYPE, SnapshotError.UNKNOWN)
         End Try
     End Sub
 
@@ -191,19 +194,25 @@ Module CaptureTools
 
     Public Sub endCaptureScreen(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         imageData = Clipboard.GetDataObject
-        ' If there is no bitmap on the clipboard, bmp keeps its previous image and the ready event
-        ' is still raised.
-        If imageData.GetDataPresent(GetType(System.Drawing.Bitmap)) Then
+        ' If there is no bitmap on the clipboard, bmp keeps its previous image and, as when the
+        ' capture cannot start, the form comes back with the error instead of the ready event.
+        Dim captured As Boolean = imageData.GetDataPresent(GetType(System.Drawing.Bitmap))
+        If captured Then
             bmp = CType(imageData.GetData(GetType(System.Drawing.Bitmap)), System.Drawing.Bitmap)
         End If
         ' The captured image is replaced first. Errors while restoring the earlier contents are
-        ' ignored, so capture-ready still fires.
+        ' ignored, so the capture still ends below.
         Clipboard.SetDataObject(0)
         Try
             Clipboard.SetDataObject(oldImageData)
         Catch ex As Exception
         End Try
-        raiseCaptureScreenReady(True)
+        If captured Then
+            raiseCaptureScreenReady(True)
+        Else
+            form1.Show()
+            displayError(SnapshotError.ERROR_TYPE, SnapshotError.UNKNOWN)
+        End If
     End Sub
 
     Public Sub uploadBmpToServer()

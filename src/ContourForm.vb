@@ -30,6 +30,7 @@ Public Class ContourForm
         Me.Width = w + thickness * 2
         Me.Height = h + thickness * 2 + 28
 
+        formGraphics.Dispose()
         formGraphics = Me.CreateGraphics()
         addLog("Showing contourform at x:" & x & ", y:" & y & ", w:" & w & ", h:" & h)
     End Sub
@@ -42,6 +43,7 @@ Public Class ContourForm
     Public Sub resetPen(Optional ByVal contourType As Single = 1)
         ' Any contourType other than 0 gives green.
         Dim penColor As System.Drawing.Color = IIf(contourType = 0, Color.Red, Color.Green)
+        If Not (myPen Is Nothing) Then myPen.Dispose()
         myPen = New Pen(penColor, thickness)
         ' A zero handle makes the next draw treat any window as new.
         oldHwnd = New System.IntPtr
@@ -60,6 +62,7 @@ Public Class ContourForm
 
         GetWindowRect(pointedWindowHwnd, wRect) ' nb:pointedWindowHwnd sera privati ou flash, mais il y en a meme.
 
+        formGraphics.Dispose()
         formGraphics = Me.CreateGraphics()
 
         x = wRect.left
@@ -70,7 +73,8 @@ Public Class ContourForm
         Me.Height = h + thickness * 2 + 28
         Me.Left = x - thickness
         Me.Top = y - thickness - 28
-        Me.Refresh()
+        ' A window already framed is not cleared, so its frame stays.
+        If Not pointedWindowHwnd.Equals(oldHwnd2) Then Me.Refresh()
 
         ' The frame is drawn only on the second consecutive call for the same handle that has not
         ' been framed yet; oldHwnd2 then blocks redraws until resetPen clears both handles.

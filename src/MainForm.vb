@@ -309,7 +309,7 @@ Partial Public Class MainForm
         Dim monitorList As New ArrayList  'vs(3) collection
         Dim i As Integer = 1
         For Each m As Screen In Screen.AllScreens   ' we can have m as nothing so tests are needed
-            If (Not m Is Nothing) Or m.DeviceName.IndexOf("DISPLAYV1") <= 0 Then      ' DISPLAYV1 is a Win NT convention
+            If (Not m Is Nothing) AndAlso m.DeviceName.IndexOf("DISPLAYV1") <= 0 Then      ' DISPLAYV1 is a Win NT convention
                 Dim monitorInfo As New MonitorInfo(m, i)
                 i += 1
                 monitorList.Add(monitorInfo)
@@ -522,6 +522,8 @@ Partial Public Class MainForm
         For Each m As MonitorInfo In monitors
             ProjectionTools.showMonitorIDForm(m)
         Next
+        ' Labels from an earlier call close with these, not before them.
+        If Not IsNothing(ProjectionTools.timerMon) Then ProjectionTools.timerMon.Stop()
         ProjectionTools.timerMon = Tools.CallLater(AddressOf ProjectionTools.closeMonitorIDForms, 5000)
     End Sub
 

@@ -23,6 +23,10 @@ Public Class MonitorID
         path.AddString(CStr(id), family, style, size, origin, format)
         ' Limiting the region to the digit outlines leaves only the number visible on the
         ' borderless black form.
+        Dim oldRegion As Region = Me.Region
         Me.Region = New Region(path)
+        If Not (oldRegion Is Nothing) Then oldRegion.Dispose()
+        path.Dispose()
+        family.Dispose()
     End Sub
 End Class

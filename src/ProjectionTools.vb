@@ -93,6 +93,8 @@ Partial Module ProjectionTools
         monY = -1
         If (dc = False) Then
             projectedAreaTitle = getPointedWindowTitle()
+            ' The title may have replaced the window by its titled ancestor.
+            Tools.GetWindowRect(pointedWindowHwnd, selectedRegion)
             Tools.addLog("Projected area title is (" & projectedAreaTitle & ")")
             ' A leading Chr(0) is treated as an empty title. The returned buffer starts as
             ' Space(255), so Chars(0) has a character to read.
@@ -180,9 +182,9 @@ Partial Module ProjectionTools
 
     Private Sub initProjection()
         
-        ' Sends message 16 to any running tray window for this room before the new projection
-        ' starts.
-        closeOP()
+        ' Sends message 16 to any tray window for this room left from an earlier start, unless a
+        ' projection runs: that one is re-targeted below.
+        If Not projecting Then closeOP()
 
 
         If (Preferences.useInternalProjector) Then
@@ -270,8 +272,8 @@ Partial Module ProjectionTools
 
         If (Preferences.projectParentWindows = True) Then
             ' Replaces pointedWindowHwnd with the first ancestor that has title text, so capture
-            ' and focus then apply to that ancestor.
-            While (checkTitle <= 0)
+            ' and focus then apply to that ancestor. With no titled ancestor it stops at the top.
+            While (checkTitle <= 0) And Not Tools.GetParent(pointedWindowHwnd).Equals(IntPtr.Zero)
                 pointedWindowHwnd = Tools.GetParent(pointedWindowHwnd)
                 checkTitle = Tools.GetWindowText(pointedWindowHwnd, title, 255)
             End While
@@ -300,9 +302,9 @@ Partial Module ProjectionTools
     Public Sub setProjectedWindowFocus(ByVal h As IntPtr)
         Dim winThreadId As Integer = Tools.GetWindowThreadProcessId(h, IntPtr.Zero)
         ' Input is attached only for the SetForegroundWindow call and detached right after it.
-        Tools.AttachThreadInput(winThreadId, 0, True)
+        Tools.AttachThreadInput(winThreadId, AppDomain.GetCurrentThreadId(), True)
         Tools.SetForegroundWindow(h)
-        Tools.AttachThreadInput(winThreadId, 0, False)
+        Tools.AttachThreadInput(winThreadId, AppDomain.GetCurrentThreadId(), False)
     End Sub
 
     ' _ Tests if another instance of OP running. If another OP is running, stop it. _
@@ -569,6 +571,7 @@ Partial Module ProjectionTools
         For Each f As MonitorID In arrMonIDs
             f.Close()
         Next
+        arrMonIDs.Clear()
     End Sub
 
     Public Sub updateProjectorLocation()

@@ -94,7 +94,9 @@ Public Class RegionSelector
             calculateCoordinates(e.X, e.Y)
 
             ' Draw the selection rectangle.
-            image.CreateGraphics.DrawRectangle(myPen, Rectangle.FromLTRB(X1, Y1, X2, Y2))
+            Using g As Graphics = image.CreateGraphics
+                g.DrawRectangle(myPen, Rectangle.FromLTRB(X1, Y1, X2, Y2))
+            End Using
         End If
 
     End Sub

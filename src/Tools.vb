@@ -113,10 +113,10 @@ End Class
     Public Declare Function SetCursor Lib "user32" (ByVal hCursor As IntPtr) As Long
     ' Both names may be Nothing, which Mono's in-out VB string marshalling can't take: they go as plain C strings.
     Public Declare Function FindWindow Lib "user32" Alias "FindWindowA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpClassName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpWindowName As String) As IntPtr
-    Public Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Long, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Long
+    Public Declare Function PostMessage Lib "user32" Alias "PostMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Long
     Public Declare Function SetCapture Lib "user32" (ByVal hwnd As IntPtr) As IntPtr
     Public Declare Function ReleaseCapture Lib "user32" () As Long
-    Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As IntPtr, ByVal lpString As String, ByVal cch As Long) As Long
+    Public Declare Function GetWindowText Lib "user32" Alias "GetWindowTextA" (ByVal hwnd As IntPtr, ByVal lpString As String, ByVal cch As Integer) As Integer
     Public Declare Function GetClassName Lib "user32" Alias "GetClassNameA" (ByVal hwnd As Long, ByVal lpClassName As String, ByVal nMaxCount As Long) As Long
     Public Declare Function GetCursorPos Lib "User32" (ByRef lpPoint As POINT) As Boolean
     Public Declare Function WindowFromPoint Lib "user32.dll" (ByVal pt As POINT) As IntPtr
@@ -147,7 +147,7 @@ End Class
     Public Declare Function ReleaseDC Lib "user32" (ByVal hwnd As IntPtr, ByVal hdc As Long) As Long
     Public Declare Function IsChild Lib "user32.dll" (ByVal hWndParent As IntPtr, ByVal hwnd As IntPtr) As Boolean
     Public Declare Function GetParent Lib "user32" (ByVal hwnd As IntPtr) As IntPtr
-    Public Declare Function GetNextWindow Lib "user32" Alias "GetWindow" (ByVal hwnd As IntPtr, ByVal wFlag As Long) As IntPtr
+    Public Declare Function GetNextWindow Lib "user32" Alias "GetWindow" (ByVal hwnd As IntPtr, ByVal wFlag As Integer) As IntPtr
     Public Declare Auto Function ShowWindow Lib "user32" (ByVal hWnd As IntPtr, ByVal nCmdShow As Long) As Long
     Private Declare Function SystemParametersInfo Lib "user32" Alias "SystemParametersInfoA" (ByVal uAction As  _
                                                                                               Integer, ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As  _

@@ -73,6 +73,21 @@ Public Class CaptureTests
     End Sub
 
     <Fact>
+    Public Sub ACaptureThatFindsNoPictureOnTheClipboardReportsIt()
+        Room.sendRoomSettings(True, True)
+        Dim mark As Integer = Room.mark()
+        Room.onUi(Sub()
+                      Tools.form1.captureFullScreen.PerformClick()
+                      ' Text copied while the capture waits takes the picture's place.
+                      Projector.Clipboard.SetDataObject("notes")
+                  End Sub)
+        Assert.Contains("<string>snapshot_error</string><string>UNKNOWN</string>", Room.waitForCall("sendError", mark))
+        Room.waitFor(Function() Tools.form1.Visible)
+        Assert.False(Room.onUi(Function() Tools.form1.thumbnail.Visible))
+        Room.sendRoomSettings(True)
+    End Sub
+
+    <Fact>
     Public Sub CaptureRegionCropsTheDraggedRectangle()
         captureOver(SCREEN, Sub() Room.onUi(Sub() Tools.form1.captureRegionButton.PerformClick()), Function() Tools.myRegionSelector.Visible)
         Room.xdotool("mousemove 600 480 mousedown 1 mousemove 700 550 mousemove 800 580 mouseup 1")

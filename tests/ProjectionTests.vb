@@ -59,8 +59,9 @@ Public Class ProjectionTests
     Public Sub DisplayMonitorLabelsShowsEachMonitorsNumberForFiveSeconds()
         Room.send("displayMonitorLabels")
         Room.waitFor(Function() ProjectionTools.arrMonIDs.Count = 1 AndAlso CType(ProjectionTools.arrMonIDs(0), MonitorID).Visible)
-        Assert.Equal(1, Room.onUi(Function() CType(ProjectionTools.arrMonIDs(0), MonitorID).id))
-        Room.waitFor(Function() Not CType(ProjectionTools.arrMonIDs(0), MonitorID).Visible, True, 8000)
+        Dim label As MonitorID = Room.onUi(Function() CType(ProjectionTools.arrMonIDs(0), MonitorID))
+        Assert.Equal(1, Room.onUi(Function() label.id))
+        Room.waitFor(Function() Not label.Visible, True, 8000)
     End Sub
 
     <Fact>
@@ -118,6 +119,24 @@ Public Class ProjectionTests
     End Sub
 
     <Fact>
+    Public Sub WithParentWindowsOnAWindowWithNoTitledAncestorIsProjectedItself()
+        Dim untitled As IntPtr = Room.openWindow("Untitled", New Rectangle(300, 300, 400, 300))
+        Room.onUi(Sub() Room.window("Untitled").Text = "")
+        Room.send("sendProjectionSettings", False, False, False, False, False, True, False, "16", False)
+        Room.waitFor(Function() Preferences.projectParentWindows)
+        Try
+            Dim mark As Integer = Room.mark()
+            Room.send("projectApplication", untitled.ToInt32().ToString())
+            waitForEngine(mark)
+            Assert.Equal({"0", untitled.ToString()}, Room.engineFields().Skip(11))
+            Assert.Equal("part of a window", title())
+        Finally
+            Room.send("sendProjectionSettings", False, False, False, False, False, False, False, "24", False)
+            Room.waitFor(Function() Not Preferences.projectParentWindows, False)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProjectApplicationRestoresAMinimisedWindowFirst()
         Dim slides As IntPtr = Room.openWindow(SLIDES_TITLE, New Rectangle(300, 300, 400, 300))
         Tools.ShowWindow(slides, Tools.SW_MINIMIZE)
@@ -165,8 +184,11 @@ Public Class ProjectionTests
         Dim mark As Integer = Room.mark()
         Room.send("projectApplication", slides.ToInt32().ToString())
         waitForEngine(mark)
+        Dim drawnWith As Graphics = Room.onUi(Function() Tools.myProjectingContourForm.formGraphics)
         Room.onUi(Sub() Room.window(SLIDES_TITLE).Location = New Drawing.Point(350, 320))
         Room.waitFor(Function() Tools.myProjectingContourForm.Left = 346 And Tools.myProjectingContourForm.Bounds = around(slides))
+        ' Each redraw lets the graphics it replaces go.
+        Assert.Throws(Of ArgumentException)(Function() drawnWith.DpiX)
 
         mark = Room.mark()
         Room.onUi(Sub() Room.window(SLIDES_TITLE).Size = New Size(450, 320))
@@ -183,19 +205,23 @@ Public Class ProjectionTests
     End Sub
 
     <Fact>
-    Public Sub ASecondProjectionStartsTheEngineAgainOnTheNewWindow()
+    Public Sub ASecondProjectionRetargetsTheRunningEngineToTheNewWindow()
         Dim slides As IntPtr = Room.openWindow(SLIDES_TITLE, New Rectangle(300, 300, 400, 300))
         Dim mark As Integer = Room.mark()
         Room.send("projectFullScreen")
         waitForEngine(mark)
         Room.send("projectionStarted")
         Room.waitFor(Function() ProjectionTools.projecting)
+        Dim engine As IntPtr = Room.engineWindow()
         mark = Room.mark()
         Room.send("projectApplication", slides.ToInt32().ToString())
         Room.waitForCall("red5ReprojectingWindow_Pause", mark)
         Room.waitForCall("red5ReprojectingWindow_Resume", mark)
-        waitForEngine(mark)
-        Assert.Equal({"0", slides.ToString()}, Room.engineFields().Skip(11))
+        Assert.Equal(engine, Room.engineWindow())
+        Threading.Thread.Sleep(500)
+        ' The engine now follows the new window.
+        Room.onUi(Sub() Room.window(SLIDES_TITLE).Location = New Drawing.Point(350, 320))
+        Room.waitFor(Function() Tools.myProjectingContourForm.Left = 346 And Tools.myProjectingContourForm.Bounds = around(slides))
     End Sub
 
     <Fact>

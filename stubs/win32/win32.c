@@ -144,7 +144,7 @@ long EnumDesktopWindows(void *desktop, EnumProc proc, void *lParam) {
     return 1;
 }
 
-long GetWindowTextA(Window w, char *buf, long max) {
+long GetWindowTextA(Window w, char *buf, int max) {
     long n;
     begin();
     n = titleOf(display(), w, buf, max);
@@ -198,7 +198,7 @@ long GetParent(Window w) {
 }
 
 /* The sibling just below w in the stacking order, or 0 at the bottom. */
-long GetWindow(Window w, long cmd) {
+long GetWindow(Window w, int cmd) {
     Display *d = display(); Window root, parent = 0, *children = NULL, next = 0; unsigned int n, i;
     begin();
     if (cmd == GW_HWNDNEXT && (parent = parentOf(d, w, &root)) && XQueryTree(d, parent, &root, &parent, &children, &n))
@@ -272,7 +272,7 @@ long ShowWindow(Window w, long cmd) {
     return end(wasVisible);
 }
 
-long PostMessageA(Window w, long msg, long wParam, long lParam) {
+long PostMessageA(Window w, int msg, long wParam, long lParam) {
     long ok;
     begin();
     ok = post(display(), w, msg, wParam, lParam);
