@@ -85,15 +85,12 @@ Partial Module ProjectionTools
         ' True when projectRegion or projectMonitor set the handle to the drafting form. In that
         ' case the caller has already filled selectedRegion, and it is not overwritten.
         Dim dc As Boolean = pointedWindowHwnd.Equals(myDraftingContourForm.Handle)
-        If (dc = False) Then
-            Tools.GetWindowRect(pointedWindowHwnd, selectedRegion)
-        End If
         ' Reset for window projection; handleWhenPointedWindowIsDesktop may set them again.
         monX = -1
         monY = -1
         If (dc = False) Then
             projectedAreaTitle = getPointedWindowTitle()
-            ' The title may have replaced the window by its titled ancestor.
+            ' Read after the title, which may have replaced the window by its titled ancestor.
             Tools.GetWindowRect(pointedWindowHwnd, selectedRegion)
             Tools.addLog("Projected area title is (" & projectedAreaTitle & ")")
             ' A leading Chr(0) is treated as an empty title. The returned buffer starts as
