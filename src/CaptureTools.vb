@@ -113,7 +113,7 @@ Module CaptureTools
         pHandle = SelectObject(sourceDC, bHandle)
         ' BitBlt takes the destination first. This copies fw by fh pixels from the display DC
         ' (desteinationDC) into the bitmap selected in sourceDC.
-        result = BitBlt(sourceDC, 0, 0, fw, fh, desteinationDC, 0, 0, &HCC0020)
+        result = BitBlt(sourceDC, 0, 0, fw, fh, desteinationDC, 0, 0, SRCCOPY)
         bHandle = SelectObject(sourceDC, pHandle)
         result = DeleteDC(desteinationDC)
         result = DeleteDC(sourceDC)

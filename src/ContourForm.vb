@@ -26,9 +26,9 @@ Public Class ContourForm
         Me.Left = x - thickness
         ' The form extends 28 px above the target window, plus the frame width. For y = 100 the
         ' top is 68.
-        Me.Top = y - 28 - thickness ' nb: 28 = height of form caption (when in normal screen size (unscaled when opening the form)) 
+        Me.Top = y - DRAWING_MENU_HEIGHT - thickness ' nb: DRAWING_MENU_HEIGHT = height of form caption (when in normal screen size (unscaled when opening the form)) 
         Me.Width = w + thickness * 2
-        Me.Height = h + thickness * 2 + 28
+        Me.Height = h + thickness * 2 + DRAWING_MENU_HEIGHT
 
         formGraphics.Dispose()
         formGraphics = Me.CreateGraphics()
@@ -40,9 +40,9 @@ Public Class ContourForm
         resetPen()
     End Sub
 
-    Public Sub resetPen(Optional ByVal contourType As Single = 1)
-        ' Any contourType other than 0 gives green.
-        Dim penColor As System.Drawing.Color = IIf(contourType = 0, Color.Red, Color.Green)
+    Public Sub resetPen(Optional ByVal contourType As Single = CONTOUR_PROJECTING)
+        ' Any contourType other than CONTOUR_SELECTING gives green.
+        Dim penColor As System.Drawing.Color = IIf(contourType = CONTOUR_SELECTING, Color.Red, Color.Green)
         If Not (myPen Is Nothing) Then myPen.Dispose()
         myPen = New Pen(penColor, thickness)
         ' A zero handle makes the next draw treat any window as new.
@@ -70,9 +70,9 @@ Public Class ContourForm
         w = wRect.right - wRect.left
         h = wRect.bottom - wRect.top
         Me.Width = w + thickness * 2
-        Me.Height = h + thickness * 2 + 28
+        Me.Height = h + thickness * 2 + DRAWING_MENU_HEIGHT
         Me.Left = x - thickness
-        Me.Top = y - thickness - 28
+        Me.Top = y - thickness - DRAWING_MENU_HEIGHT
         ' A window already framed is not cleared, so its frame stays.
         If Not pointedWindowHwnd.Equals(oldHwnd2) Then Me.Refresh()
 

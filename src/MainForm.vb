@@ -584,7 +584,7 @@ Partial Public Class MainForm
             If Preferences.useInternalProjector Then        'this last condition should become useless in 4.1
                 FlashModule.sendNotification("SHOWING_WINDOW")
             Else
-                Tools.setNotification(True, "Showing window...", 1)
+                Tools.setNotification(True, "Showing window...", Tools.NT_NOTIFYING)
             End If
             Tools.ShowWindow(hwnd, Tools.SW_RESTORE)  'restores window if minimized
             Tools.CallLater(AddressOf ProjectionTools.projectPointedWindow_helper, 4000)
@@ -676,7 +676,7 @@ Partial Public Class MainForm
                     If Preferences.useInternalProjector Then
                         FlashModule.sendNotification("SOMEONE_STOPPED_PROJECTION")
                     Else
-                        Tools.setNotification(True, stopperName & " has stopped your projection.", 0)
+                        Tools.setNotification(True, stopperName & " has stopped your projection.", Tools.NT_SHOWING)
                     End If
                 End If
 
@@ -690,7 +690,7 @@ Partial Public Class MainForm
                 If Preferences.useInternalProjector Then
                     FlashModule.sendNotification("PROJECTION_INTERRUPTED")
                 Else
-                    Tools.setNotification(True, "Projection interrupted. reconnecting...", 2)
+                    Tools.setNotification(True, "Projection interrupted. reconnecting...", Tools.NT_CONNECTING)
                 End If
 
             Case "connectionToOPFailed" 'on sending fail so when setError is defined (also now is sent at http.onstatus call) in NetManager.

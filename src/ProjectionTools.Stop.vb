@@ -1,7 +1,7 @@
 Partial Module ProjectionTools
 
     ''' <summary>
-    ''' Messages to op4.exe besides 16 (close) and the retargets 1029, 1030, 1031 and 1036.
+    ''' Messages to op4.exe besides WM_CLOSE and the retargets 1029, 1030, 1031 and 1036.
     ''' </summary>
     Public Enum MESSAGE_CODES
         SET_ERROR = 1037

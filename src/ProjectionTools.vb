@@ -156,7 +156,7 @@ Partial Module ProjectionTools
         ' Insets the drafting form from the monitor edges: x + 8, y + 64, width - 16, height - 72.
         ' A 1920 x 1080 monitor at (0, 0) gives (8, 64) and 1904 x 1008.
         myDraftingContourForm.resizeWindow(selectedRegion.left + 2 * margin, _
-                        selectedRegion.top + 2 * (28 + margin), _
+                        selectedRegion.top + 2 * (DRAWING_MENU_HEIGHT + margin), _
                         selectedRegion.right - selectedRegion.left - 16, _
                         selectedRegion.bottom - selectedRegion.top - 72)
 
@@ -179,7 +179,7 @@ Partial Module ProjectionTools
 
     Private Sub initProjection()
         
-        ' Sends message 16 to any tray window for this room left from an earlier start, unless a
+        ' Sends WM_CLOSE to any tray window for this room left from an earlier start, unless a
         ' projection runs: that one is re-targeted below.
         If Not projecting Then closeOP()
 
@@ -188,7 +188,7 @@ Partial Module ProjectionTools
             FlashModule.sendNotification("CONNECTING")
         Else
             updateProjectorLocation()
-            setNotification(True, "Connecting...", 2)
+            setNotification(True, "Connecting...", NT_CONNECTING)
 
             FlashModule.onInitProjection()
         End If
@@ -198,7 +198,7 @@ Partial Module ProjectionTools
                        selectedRegion.right - selectedRegion.left, _
                        selectedRegion.bottom - selectedRegion.top)
 
-        myProjectingContourForm.resetPen(1)
+        myProjectingContourForm.resetPen(CONTOUR_PROJECTING)
 
         myProjectingContourForm.draw()
         myProjectingContourForm.draw()
@@ -226,7 +226,7 @@ Partial Module ProjectionTools
                    selectedRegion.right - selectedRegion.left, _
                    selectedRegion.bottom - selectedRegion.top)
 
-        myProjectingContourForm.resetPen(1)
+        myProjectingContourForm.resetPen(CONTOUR_PROJECTING)
 
         myProjectingContourForm.draw()
         myProjectingContourForm.draw()
@@ -246,9 +246,9 @@ Partial Module ProjectionTools
         ' Moves the top edge down 28 pixels and keeps the bottom edge. Top 100 and height 300
         ' become top 128 and height 272.
         myDraftingContourForm.resizeWindow(selectedRegion.left, _
-                     selectedRegion.top + 28, _
+                     selectedRegion.top + DRAWING_MENU_HEIGHT, _
                      selectedRegion.right - selectedRegion.left, _
-                     selectedRegion.bottom - selectedRegion.top - 28)
+                     selectedRegion.bottom - selectedRegion.top - DRAWING_MENU_HEIGHT)
         pointedWindowHwnd = myDraftingContourForm.Handle
 
         ' With the drafting handle set, projectPointedWindow keeps selectedRegion and uses the
@@ -285,7 +285,7 @@ Partial Module ProjectionTools
     Private Sub handleWhenPointedWindowIsDesktop()
         '_ Determine if the window pointed to is a desktop. _
 
-        If Tools.GetNextWindow(pointedWindowHwnd, 2).Equals(IntPtr.Zero) Then
+        If Tools.GetNextWindow(pointedWindowHwnd, GW_HWNDNEXT).Equals(IntPtr.Zero) Then
             projectedAreaTitle = "Desktop"
             projectFS = PRFS_MONITOR
             ' Desktop mode is sent with the last mouse point instead of a window handle.
@@ -313,7 +313,7 @@ Partial Module ProjectionTools
 
         removingOldOP = True
 
-        If sendMsgToOP(16, 0) Then
+        If sendMsgToOP(WM_CLOSE, 0) Then
             stopProjection()
         End If
 
@@ -329,7 +329,7 @@ Partial Module ProjectionTools
         If Not hOP.Equals(IntPtr.Zero) Then
             ' closingOldProj stays True after posting; nothing here resets it.
             closingOldProj = True
-            Tools.PostMessage(hOP, 1025, IntPtr.Zero, IntPtr.Zero)
+            Tools.PostMessage(hOP, WM_USER + 1, IntPtr.Zero, IntPtr.Zero)
         End If
     End Sub
 
@@ -416,7 +416,7 @@ Partial Module ProjectionTools
         If (Preferences.useInternalProjector) Then
             FlashModule.sendNotification("PROJECTED_AREA_TITLE")
         Else
-            setNotification(True, projectedAreaTitle, 0)
+            setNotification(True, projectedAreaTitle, NT_SHOWING)
         End If
 
         FlashModule.red5ReprojectingWindow_Resume()
@@ -430,7 +430,7 @@ Partial Module ProjectionTools
                 If projectingRegion Then
                     xInfo = 12
                 End If
-                message = 1024 + xInfo
+                message = WM_USER + xInfo
             Case PRFS_MONITOR
                 ' Monitor point (1921, 1) packs to 125894657.
                 params = monX * 65536 + monY
@@ -464,7 +464,7 @@ Partial Module ProjectionTools
             If (Preferences.useInternalProjector) Then
                 FlashModule.sendNotification("STOPPING")
             Else
-                setNotification(True, "Stopping...", 1)
+                setNotification(True, "Stopping...", NT_NOTIFYING)
             End If
         End If
 
@@ -479,14 +479,14 @@ Partial Module ProjectionTools
     ' _ Close the projection. _
 
     Public Sub closeOP(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
-        sendMsgToOP(16, 0)
+        sendMsgToOP(WM_CLOSE, 0)
     End Sub
 
     ' _ If the close message cannot be sent to OP, stop the projection. _
 
     Public Sub tryToStopProjection(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         ' Falls back to stopProjection only when no tray window for this room exists.
-        If Not sendMsgToOP(16, 0) Then
+        If Not sendMsgToOP(WM_CLOSE, 0) Then
             addLog("closing op: send message to OP did not work.")
             stopProjection()
         End If
@@ -503,7 +503,7 @@ Partial Module ProjectionTools
         If (Preferences.useInternalProjector) Then
             FlashModule.sendNotification("CLEAR")
         Else
-            setNotification(False, "", 1)
+            setNotification(False, "", NT_NOTIFYING)
         End If
         FlashModule.red5ReprojectingWindow_Pause()
         ' The notification is cleared and the stream paused first; restartProjection resumes it
@@ -525,14 +525,14 @@ Partial Module ProjectionTools
             setProjectedWindowFocus(pointedWindowHwnd)
         End If
 
-        myProjectingContourForm.resetPen(1)
+        myProjectingContourForm.resetPen(CONTOUR_PROJECTING)
         myProjectingContourForm.draw()
         myProjectingContourForm.draw()
 
         If (Preferences.useInternalProjector) Then
             FlashModule.sendNotification("PROJECTED_AREA_TITLE")
         Else
-            setNotification(True, projectedAreaTitle, 0)
+            setNotification(True, projectedAreaTitle, NT_SHOWING)
         End If
 
         Tools.showPenButton(True)

@@ -360,7 +360,7 @@ End Class
             Try
 
                 response = request.GetResponse()
-                If response.StatusCode = 200 Then
+                If response.StatusCode = System.Net.HttpStatusCode.OK Then
                     Dim responseStream As System.IO.Stream
                     responseStream = response.GetResponseStream()
                     Dim responseEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
@@ -451,13 +451,13 @@ End Class
             ProjectionTools.driverIsBeingUsed = False
 
         ElseIf m.Msg = WM_USER + 9 Then
-            ' Resize and move messages are acted on only while projectFS is 0.
-            If ProjectionTools.projectFS = 0 Then
+            ' Resize and move messages are acted on only while projectFS is PRFS_NONE.
+            If ProjectionTools.projectFS = ProjectionTools.PRFS_NONE Then
                 Console.WriteLine("msg from VNC : resized")
                 projectedWindowModified(True)
             End If
         ElseIf m.Msg = WM_USER + 10 Then
-            If ProjectionTools.projectFS = 0 Then
+            If ProjectionTools.projectFS = ProjectionTools.PRFS_NONE Then
                 Console.WriteLine("msg from VNC : moved")
                 projectedWindowModified(False)
             End If
@@ -522,7 +522,7 @@ End Class
     Public Sub onWandMouseDown()
 
         myDraftingContourForm.Show()
-        myDraftingContourForm.resetPen(0.0F)
+        myDraftingContourForm.resetPen(CONTOUR_SELECTING)
         ' Capture sends mouse moves and the button release to myHwnd even when the pointer is over
         ' another application.
         SetCapture(myHwnd)
@@ -598,13 +598,13 @@ End Class
     End Sub
 
     ''' <summary>
-    ''' The "Showing: " prefix is added only for NT_SHOWING. The stop button appears only for types 0
-    ''' and 2, and only when the internal projector is not used.
+    ''' The "Showing: " prefix is added only for NT_SHOWING. The stop button appears only for
+    ''' NT_SHOWING and NT_CONNECTING, and only when the internal projector is not used.
     ''' </summary>
     Public Sub setNotification(ByVal showIt As Boolean, Optional ByVal text As String = "", Optional ByVal type As Integer = NT_NOTIFYING)
         form1.notificationLabel.Text = IIf(type = NT_SHOWING, "Showing: ", "") & text
         form1.notificationLabel.Visible = showIt
-        form1.stopProjectionButton.Visible = Not Preferences.useInternalProjector And (type = 0 Or type = 2)
+        form1.stopProjectionButton.Visible = Not Preferences.useInternalProjector And (type = NT_SHOWING Or type = NT_CONNECTING)
     End Sub
     ''' <summary>
     ''' Returns a one-shot timer. removeTimer is attached before func, so the timer is stopped and
