@@ -219,7 +219,7 @@ Partial Public Class MainForm
         PrEvents.designCaptureRegionReadyHandler(New PrEvents.CaptureRegionReadyEventHandler(AddressOf CaptureTools.doCrop))
         If Not CaptureTools.beginCaptureScreen() Then
             Me.Show()
-            Tools.displayError("snapshot_error", "UNKNOWN")
+            Tools.displayError(SnapshotError.ERROR_TYPE, SnapshotError.UNKNOWN)
         End If
     End Sub
     Private Sub captureFullScreen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles captureFullScreen.Click
@@ -229,7 +229,7 @@ Partial Public Class MainForm
         PrEvents.designCaptureScreenReadyHandler(New PrEvents.CaptureScreenReadyEventHandler(AddressOf CaptureTools.imagePreviewShow))
         If Not CaptureTools.beginCaptureScreen() Then
             Me.Show()
-            Tools.displayError("snapshot_error", "UNKNOWN")
+            Tools.displayError(SnapshotError.ERROR_TYPE, SnapshotError.UNKNOWN)
         End If
     End Sub
     Private Sub captureWand_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles captureWand.MouseDown
@@ -582,7 +582,7 @@ Partial Public Class MainForm
         ProjectionTools.pointedWindowHwnd = hwnd
         If Tools.IsIconic(hwnd) Then
             If Preferences.useInternalProjector Then        'this last condition should become useless in 4.1
-                FlashModule.sendNotification("SHOWING_WINDOW")
+                FlashModule.sendNotification(ProjectorNotification.SHOWING_WINDOW)
             Else
                 Tools.setNotification(True, "Showing window...", Tools.NT_NOTIFYING)
             End If
@@ -674,7 +674,7 @@ Partial Public Class MainForm
                 ProjectionTools.stopProjection()
                 If stopperNo <> Preferences.userNo Then
                     If Preferences.useInternalProjector Then
-                        FlashModule.sendNotification("SOMEONE_STOPPED_PROJECTION")
+                        FlashModule.sendNotification(ProjectorNotification.SOMEONE_STOPPED_PROJECTION)
                     Else
                         Tools.setNotification(True, stopperName & " has stopped your projection.", Tools.NT_SHOWING)
                     End If
@@ -688,7 +688,7 @@ Partial Public Class MainForm
                 Tools.addLog("Projection interrupted. Trying to reconnect...")
 
                 If Preferences.useInternalProjector Then
-                    FlashModule.sendNotification("PROJECTION_INTERRUPTED")
+                    FlashModule.sendNotification(ProjectorNotification.PROJECTION_INTERRUPTED)
                 Else
                     Tools.setNotification(True, "Projection interrupted. reconnecting...", Tools.NT_CONNECTING)
                 End If
@@ -700,7 +700,7 @@ Partial Public Class MainForm
 
                 Tools.addLog("Projection failed.  Please retry.")
                 If Preferences.useInternalProjector Then
-                    Tools.displayError("projector_error", "OP_CONNECTION_FAILED")
+                    Tools.displayError(ProjectorError.ERROR_TYPE, ProjectorError.OP_CONNECTION_FAILED)
                 Else
                     Dim msg As String = "Projection failed.  Please retry."
                     MsgBox(msg, vbCritical, "Error")

@@ -23,12 +23,12 @@ Partial Module ProjectionTools
         If anotherPresenterProjected Then
             anotherPresenterProjected = False
             If Preferences.useInternalProjector Then
-                FlashModule.sendNotification("ANOTHER_PRESENTER")
+                FlashModule.sendNotification(ProjectorNotification.ANOTHER_PRESENTER)
             Else
                 setNotification(True, "Another presenter is projecting.", NT_NOTIFYING)
             End If
         ElseIf Preferences.useInternalProjector Then
-            FlashModule.sendNotification("CLEAR")
+            FlashModule.sendNotification(ProjectorNotification.CLEAR)
         Else
             setNotification(False)
         End If

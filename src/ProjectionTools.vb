@@ -185,7 +185,7 @@ Partial Module ProjectionTools
 
 
         If (Preferences.useInternalProjector) Then
-            FlashModule.sendNotification("CONNECTING")
+            FlashModule.sendNotification(ProjectorNotification.CONNECTING)
         Else
             updateProjectorLocation()
             setNotification(True, "Connecting...", NT_CONNECTING)
@@ -414,7 +414,7 @@ Partial Module ProjectionTools
     Public Sub restartProjection(Optional ByVal sender As Object = Nothing, Optional ByVal e As EventArgs = Nothing)
         addLog("Restarting projection.")
         If (Preferences.useInternalProjector) Then
-            FlashModule.sendNotification("PROJECTED_AREA_TITLE")
+            FlashModule.sendNotification(ProjectorNotification.PROJECTED_AREA_TITLE)
         Else
             setNotification(True, projectedAreaTitle, NT_SHOWING)
         End If
@@ -462,7 +462,7 @@ Partial Module ProjectionTools
     Public Sub onStopProjectionClicked()
         If Not (anotherPresenterProjected) Then 'Don't overwrite his message with ours.
             If (Preferences.useInternalProjector) Then
-                FlashModule.sendNotification("STOPPING")
+                FlashModule.sendNotification(ProjectorNotification.STOPPING)
             Else
                 setNotification(True, "Stopping...", NT_NOTIFYING)
             End If
@@ -501,7 +501,7 @@ Partial Module ProjectionTools
 
     Public Sub stopProjectionTemporarily()
         If (Preferences.useInternalProjector) Then
-            FlashModule.sendNotification("CLEAR")
+            FlashModule.sendNotification(ProjectorNotification.CLEAR)
         Else
             setNotification(False, "", NT_NOTIFYING)
         End If
@@ -530,7 +530,7 @@ Partial Module ProjectionTools
         myProjectingContourForm.draw()
 
         If (Preferences.useInternalProjector) Then
-            FlashModule.sendNotification("PROJECTED_AREA_TITLE")
+            FlashModule.sendNotification(ProjectorNotification.PROJECTED_AREA_TITLE)
         Else
             setNotification(True, projectedAreaTitle, NT_SHOWING)
         End If

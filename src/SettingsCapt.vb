@@ -14,7 +14,7 @@ Public Class SettingsCapt
         ' open.
         If doAutoName.Checked And autoName.Text = "" Then
             If Preferences.useInternalProjector Then
-                Tools.displayError("snapshot_error", "AUTONAME_EMPTY")
+                Tools.displayError(SnapshotError.ERROR_TYPE, SnapshotError.AUTONAME_EMPTY)
             Else
                 MsgBox("The Auto-name field cannot be empty with your selection.")
             End If

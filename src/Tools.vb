@@ -433,7 +433,7 @@ End Class
         ElseIf m.Msg = WM_USER + 6 Then
             Console.WriteLine("msg from VNC : Out of focus")
             If Preferences.useInternalProjector Then
-                FlashModule.sendNotification("PROJECTION_SUSPENDED")
+                FlashModule.sendNotification(ProjectorNotification.PROJECTION_SUSPENDED)
             Else
                 Tools.setNotification(True, "Projection suspended - window not in focus", Tools.NT_NOTIFYING)
             End If
@@ -441,7 +441,7 @@ End Class
         ElseIf m.Msg = WM_USER + 7 Then
             Console.WriteLine("msg from VNC : Back in focus")
             If Preferences.useInternalProjector Then
-                FlashModule.sendNotification("PROJECTED_AREA_TITLE")
+                FlashModule.sendNotification(ProjectorNotification.PROJECTED_AREA_TITLE)
             Else
                 Tools.setNotification(True, ProjectionTools.projectedAreaTitle, NT_SHOWING)
             End If
