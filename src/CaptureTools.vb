@@ -97,14 +97,7 @@ Module CaptureTools
         Dim sourceDC As Integer
         Dim bHandle As Integer
         Dim pHandle As Integer
-        Dim result As Integer
-        Dim pointer As IntPtr
-        Dim driver, device, output, initdata As String
-        driver = "DISPLAY"
-        device = ""
-        output = ""
-        initdata = ""
-        desteinationDC = CreateDC(driver, device, output, initdata)
+        desteinationDC = CreateDC("DISPLAY", "", "", "")
         sourceDC = CreateCompatibleDC(desteinationDC)
 
         fw = GetDeviceCaps(desteinationDC, 8)
@@ -113,12 +106,11 @@ Module CaptureTools
         pHandle = SelectObject(sourceDC, bHandle)
         ' BitBlt takes the destination first. This copies fw by fh pixels from the display DC
         ' (desteinationDC) into the bitmap selected in sourceDC.
-        result = BitBlt(sourceDC, 0, 0, fw, fh, desteinationDC, 0, 0, SRCCOPY)
+        BitBlt(sourceDC, 0, 0, fw, fh, desteinationDC, 0, 0, SRCCOPY)
         bHandle = SelectObject(sourceDC, pHandle)
-        result = DeleteDC(desteinationDC)
-        result = DeleteDC(sourceDC)
-        pointer = New IntPtr(bHandle)
-        bmp = Image.FromHbitmap(pointer)
+        DeleteDC(desteinationDC)
+        DeleteDC(sourceDC)
+        bmp = Image.FromHbitmap(New IntPtr(bHandle))
         DeleteObject(bHandle)
 
 
@@ -133,10 +125,10 @@ Module CaptureTools
         Console.WriteLine("docrop")
 
 
-        Dim x As Object = selectedRegion.left
-        Dim y As Object = selectedRegion.top
-        Dim cw As Object = selectedRegion.right - selectedRegion.left
-        Dim ch As Object = selectedRegion.bottom - selectedRegion.top
+        Dim x As Integer = selectedRegion.left
+        Dim y As Integer = selectedRegion.top
+        Dim cw As Integer = selectedRegion.right - selectedRegion.left
+        Dim ch As Integer = selectedRegion.bottom - selectedRegion.top
         ' Any exception, such as a zero-size region that Bitmap rejects, ends the crop: bmp keeps
         ' the full capture, no preview appears, and the form comes back with the error.
         Try
@@ -160,14 +152,11 @@ Module CaptureTools
 
     Public Sub capturePointedWindow(ByVal worked As Boolean)
 
-        Dim tmp As ProjectionTools.RECT2
-
         ' The window bounds are read before the form is hidden, and the handler is set before the
         ' capture starts, so doCrop receives the result.
-        GetWindowRect(pointedWindowHwnd, tmp)
+        GetWindowRect(pointedWindowHwnd, selectedRegion)
         form1.Hide()
 
-        selectedRegion = tmp
         designCaptureScreenReadyHandler(AddressOf doCrop)
         If Not beginCaptureScreen() Then
             form1.Show()

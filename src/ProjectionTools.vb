@@ -338,12 +338,11 @@ Partial Module ProjectionTools
     Public Function sendMsgToOP(ByVal m As Long, Optional ByVal param As Long = 0) As Boolean
         addLog("About to send message to op.")
         Dim op, msgOP As IntPtr
-        Dim OPtitle As String = Nothing
-        ' Roomd ID 42 targets "Projector Tray Icon42", so only this room's instance is reached.
+        ' Room ID 42 targets "Projector Tray Icon42", so only this room's instance is reached.
         ' True means the window was found, not that the message was handled.
-        OPtitle = "Projector Tray Icon" & Preferences.roomID
+        Dim OPtitle As String = "Projector Tray Icon" & Preferences.roomID
         op = Tools.FindWindow(vbNullString, OPtitle)
-        addLog("Projector Tray Icon" & Preferences.roomID & ", hwnd = " & op.ToInt32)
+        addLog(OPtitle & ", hwnd = " & op.ToInt32)
         If op.ToInt32 <> 0 Then
             msgOP = New IntPtr(param)
             Tools.PostMessage(op, m, msgOP, IntPtr.Zero)

@@ -3,7 +3,6 @@ Imports System.Drawing
 Imports System.Drawing.Imaging
 Imports System.Windows.Forms
 Imports System.Media
-Imports ProjectionTools.RECT
 Public Class RegionSelector
     Public myPen As Pen
     Private drawing As Boolean = False

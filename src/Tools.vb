@@ -296,12 +296,10 @@ End Class
     End Function
 
     Public Function checkFileExists(ByVal fn As String) As Boolean
-        Dim result As Boolean = IO.File.Exists(fn)
-        Return result
+        Return IO.File.Exists(fn)
     End Function
 
     Public Sub screenSaver(ByVal Active As Boolean)
-        Dim blah As Long = 1
         Dim i As Long
         ' A value of -1 means the original screensaver state has not been read yet, so it is read
         ' only on the first call. If the query fails, the state is taken as 0.
@@ -365,9 +363,7 @@ End Class
                     responseStream = response.GetResponseStream()
                     Dim responseEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
                     Dim stramReadr As New System.IO.StreamReader(responseStream, responseEncoding)
-                    Dim sHTML As String
-                    sHTML = stramReadr.ReadToEnd
-                    Return sHTML
+                    Return stramReadr.ReadToEnd
                 Else
                     Return "-1"
                 End If
@@ -400,12 +396,6 @@ End Class
         Return True
     End Function
     Public Function MyWndProc(ByVal m As System.Windows.Forms.Message) As Long
-        Dim ret_val As Long
-        Dim wp As String
-        Dim lp As String
-        wp = m.WParam.ToString
-        lp = m.LParam.ToString
-
         ' Messages from the screen-sharing engine arrive as WM_USER + n, e.g. WM_USER + 1 = &H401.
         ' On WM_USER + 1, a set closingOldProj absorbs exactly one close message by clearing the
         ' flag. Otherwise the projection and all forms are closed.
@@ -421,7 +411,7 @@ End Class
 
         ElseIf m.Msg = WM_USER + 3 Then
             Console.WriteLine("msg from VNC :  Failed to connect to ISProjector")
-            addLog(" **** received WM_USER+3 - failed to connect to ISProjector wp=" & wp)
+            addLog(" **** received WM_USER+3 - failed to connect to ISProjector wp=" & m.WParam.ToString)
 
         ElseIf m.Msg = WM_USER + 4 Then
             Console.WriteLine("msg from VNC : WM_USER + 4")
@@ -513,9 +503,6 @@ End Class
         Console.WriteLine("sending to flash : resized")
     End Sub
     Public Sub DrawFrameAroundWindow()
-        Dim r As ProjectionTools.RECT2 = New ProjectionTools.RECT2()
-
-        GetWindowRect(ProjectionTools.pointedWindowHwnd, r)
         myDraftingContourForm.draw()
     End Sub
 
@@ -546,9 +533,8 @@ End Class
             ProjectionTools.mousePT.y = ProjectionTools.mousePT.y - 20
             ProjectionTools.pointedWindowHwnd = WindowFromPoint(ProjectionTools.mousePT)
             If pointingAtMyself(ProjectionTools.pointedWindowHwnd) Then
-                Dim n = New System.IntPtr(0)
                 ' A zero handle marks "no target", and onWandMouseUp then skips the selection.
-                ProjectionTools.pointedWindowHwnd = n
+                ProjectionTools.pointedWindowHwnd = IntPtr.Zero
             Else
                 DrawFrameAroundWindow()
             End If
@@ -625,7 +611,6 @@ End Class
         Dim t As Timer = CType(sender, System.Windows.Forms.Timer)
         t.Stop()
         t.Dispose()
-        t = Nothing
     End Sub
     ''' <summary>
     ''' A zero desktop handle enumerates the current desktop. The call is synchronous, so cb stays
@@ -644,7 +629,6 @@ End Class
     ''' Preferences.roomName.
     ''' </summary>
     Public Function checkIfWindowIsSC(ByVal hwnd As IntPtr, ByVal lParam As IntPtr) As Boolean
-        Dim Selected As Integer  ' If Selected > zero then this is our window
         Dim title As String   'Window title
         Dim style As Long
 
