@@ -93,23 +93,23 @@ Module CaptureTools
     End Sub
 
     Public Sub CapturePrimaryScreen()
-        Dim desteinationDC As Integer
-        Dim sourceDC As Integer
+        Dim screenDC As Integer
+        Dim memoryDC As Integer
         Dim bHandle As Integer
         Dim pHandle As Integer
-        desteinationDC = CreateDC("DISPLAY", "", "", "")
-        sourceDC = CreateCompatibleDC(desteinationDC)
+        screenDC = CreateDC("DISPLAY", "", "", "")
+        memoryDC = CreateCompatibleDC(screenDC)
 
-        fw = GetDeviceCaps(desteinationDC, 8)
-        fh = GetDeviceCaps(desteinationDC, 10)
-        bHandle = CreateCompatibleBitmap(desteinationDC, fw, fh)
-        pHandle = SelectObject(sourceDC, bHandle)
-        ' BitBlt takes the destination first. This copies fw by fh pixels from the display DC
-        ' (desteinationDC) into the bitmap selected in sourceDC.
-        BitBlt(sourceDC, 0, 0, fw, fh, desteinationDC, 0, 0, SRCCOPY)
-        bHandle = SelectObject(sourceDC, pHandle)
-        DeleteDC(desteinationDC)
-        DeleteDC(sourceDC)
+        fw = GetDeviceCaps(screenDC, 8)
+        fh = GetDeviceCaps(screenDC, 10)
+        bHandle = CreateCompatibleBitmap(screenDC, fw, fh)
+        pHandle = SelectObject(memoryDC, bHandle)
+        ' BitBlt takes the destination first: this copies fw by fh pixels from screenDC into the
+        ' bitmap selected in memoryDC.
+        BitBlt(memoryDC, 0, 0, fw, fh, screenDC, 0, 0, SRCCOPY)
+        bHandle = SelectObject(memoryDC, pHandle)
+        DeleteDC(screenDC)
+        DeleteDC(memoryDC)
         bmp = Image.FromHbitmap(New IntPtr(bHandle))
         DeleteObject(bHandle)
 
@@ -134,15 +134,14 @@ Module CaptureTools
         Try
 
 
-            Dim destRect As Rectangle = New Rectangle(x, y, cw, ch)
-            Dim patio2 As Bitmap = New Bitmap(destRect.Width, destRect.Height, bmp.PixelFormat)
-            Using g As Graphics = Graphics.FromImage(patio2)
-                Dim sourceRect As Rectangle = New Rectangle(0, 0, cw, ch)
-                ' destRect is the area read from bmp, and sourceRect is where it lands in patio2, at
-                ' 0,0.
-                g.DrawImage(bmp, sourceRect, destRect.X, destRect.Y, destRect.Width, destRect.Height, GraphicsUnit.Pixel)
+            Dim sourceRect As Rectangle = New Rectangle(x, y, cw, ch)
+            Dim cropped As Bitmap = New Bitmap(sourceRect.Width, sourceRect.Height, bmp.PixelFormat)
+            Using g As Graphics = Graphics.FromImage(cropped)
+                Dim destRect As Rectangle = New Rectangle(0, 0, cw, ch)
+                ' sourceRect is the area read from bmp, and destRect is where it lands, at 0,0.
+                g.DrawImage(bmp, destRect, sourceRect.X, sourceRect.Y, sourceRect.Width, sourceRect.Height, GraphicsUnit.Pixel)
             End Using
-            bmp = patio2
+            bmp = cropped
             imagePreviewShow(True)
         Catch ex As Exception
             form1.Show()

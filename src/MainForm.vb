@@ -663,8 +663,8 @@ Partial Public Class MainForm
 
             Case "projectApplication"
                 ' The window handle arrives as a decimal Int32.
-                Dim winHDW As Integer = Integer.Parse(invoke.FirstChild.ChildNodes(0).InnerText)
-                projectFromList(New IntPtr(winHDW))
+                Dim windowHandle As Integer = Integer.Parse(invoke.FirstChild.ChildNodes(0).InnerText)
+                projectFromList(New IntPtr(windowHandle))
 
             Case "stopProjection"    'mon event
                 ' The first argument is the user number of whoever stopped the projection, and the

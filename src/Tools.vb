@@ -362,8 +362,8 @@ End Class
                     Dim responseStream As System.IO.Stream
                     responseStream = response.GetResponseStream()
                     Dim responseEncoding As System.Text.Encoding = System.Text.Encoding.UTF8
-                    Dim stramReadr As New System.IO.StreamReader(responseStream, responseEncoding)
-                    Return stramReadr.ReadToEnd
+                    Dim streamReader As New System.IO.StreamReader(responseStream, responseEncoding)
+                    Return streamReader.ReadToEnd
                 Else
                     Return "-1"
                 End If
